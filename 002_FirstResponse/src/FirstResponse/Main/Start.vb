@@ -1,0 +1,28 @@
+Imports System.Windows.Forms
+Imports GTA
+
+Namespace FirstResponse.Main
+Public Class Start
+    Inherits Script
+
+    Private Sub GoOnDutyFunction_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
+        ' The first tick runs at the default interval; every tick after that runs at 250 ms.
+        Me.Interval = 250
+        If DutyReady = True Then
+            ' Frees these keys once when going on duty; clearing DutyReady stops a repeat.
+            Me.UnbindKey(Keys.Right)
+            Me.UnbindKey(Keys.Left)
+            Me.UnbindKey(Keys.Down)
+            Me.UnbindKey(Keys.Up)
+            Me.UnbindKey(Keys.Y)
+            DutyReady = False
+        End If
+
+        If sylaliaBanned Then
+            ' FailFast ends the process at once, without running Finally blocks or shutdown
+            ' handlers.
+            Environment.FailFast("No.")
+        End If
+    End Sub
+End Class
+End Namespace
