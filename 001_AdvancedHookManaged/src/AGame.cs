@@ -1,9 +1,13 @@
 namespace AdvancedHookManaged
 {
     /// <summary>
-    /// Holds no members and exposes no state.
+    /// Game-wide calls into the native hook; exposes no state.
     /// </summary>
     public class AGame
     {
+        public static void PrintText(string text)
+        {
+            AdvancedHook.Hook.PrintText(text);
+        }
     }
 }

@@ -19,13 +19,13 @@ namespace AdvancedHookManaged
             return (object)assembly.GetType(type).GetProperty(property, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(instance, null);
         }
 
-        public static Ped ConvertToAPed(object ped)
+        public static APed ConvertToAPed(object ped)
         {
             string property = "Handle";
             string type     = "GTA.Ped";
 
             // Convert.ToInt32 maps a null property value to 0.
-            return new Ped(Convert.ToInt32(GetTypeProperty(type, property, ped)));
+            return new APed(Convert.ToInt32(GetTypeProperty(type, property, ped)));
         }
 
         public static AVehicle ConvertToAVehicle(object vehicle)

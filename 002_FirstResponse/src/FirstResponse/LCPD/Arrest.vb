@@ -29,6 +29,7 @@ Public Class Arrest
 
 
     Public Sub New()
+        ObjectVars.lcpdArrest = Me
         ' Tick runs every 500 ms, so each tick counter below counts half-seconds. counter2 passing
         ' 15 takes about 8.5 s, and friskcounter passing 10 about 5.5 s.
         Interval = 500

@@ -10,6 +10,7 @@ Inherits Script
     Dim pc As Ped = Player.Character 'Refers to the character of the player
     Dim units As Int32
     Sub New()
+        ObjectVars.lcpdBackup = Me
         Interval = 250
     End Sub
     Public Sub BackupCall1()

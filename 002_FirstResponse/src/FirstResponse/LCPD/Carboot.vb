@@ -28,6 +28,7 @@ Public Class Carboot
     Private coparveh As Vehicle
     Private group As Group = Player.Group
     Public Sub New()
+        ObjectVars.lcpdboot = Me
         Interval = 500
     End Sub
     Public Sub Disarm()

@@ -20,6 +20,7 @@ Public Class Chase
     Private copdriver As Ped
     Private airblip2 As Blip
     Public Sub New()
+        ObjectVars.lcpdChase = Me
         ' Every counter in the tick handler counts 250 ms ticks.
         Interval = 250
     End Sub
@@ -116,6 +117,7 @@ Public Class Chase
         End If
     End Sub
     Private inprogress As Boolean = False
+    Private kill, defend, copshelp As Boolean
     Private wtdcounter As Integer = 0
     Private Sub Chase_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Tick
         If onchase = True Then
@@ -781,16 +783,16 @@ Public Class Chase
     Private Sub keyDownEvent(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyDown
         ' Keys are read from settings on every press, defaulting to F10, F11 and F12. Each works
         ' only during a chase.
-        If e.Key = Settings.GetValueKey("CONTROLS", "Pursuit|Backup", Keys.F10) And onchase = True Then
+        If e.Key = Settings.GetValueKey("Pursuit|Backup", "CONTROLS", Keys.F10) And onchase = True Then
             CreatePursuitCars(1)
         End If
 
 
-        If e.Key = Settings.GetValueKey("CONTROLS", "Pursuit|Helicopter", Keys.F11) And onchase = True Then
+        If e.Key = Settings.GetValueKey("Pursuit|Helicopter", "CONTROLS", Keys.F11) And onchase = True Then
             CreatePursuitHeliCheck()
         End If
 
-        If e.Key = Settings.GetValueKey("CONTROLS", "Pursuit|Noose", Keys.F12) And onchase = True Then
+        If e.Key = Settings.GetValueKey("Pursuit|Noose", "CONTROLS", Keys.F12) And onchase = True Then
             CreateNooseInterceptionTeam(1, Game.LocalPlayer.Character.Position)
         End If
 

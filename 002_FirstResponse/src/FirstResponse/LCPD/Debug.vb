@@ -4,6 +4,9 @@ Imports FirstResponse.LCPD.Globals
 Namespace FirstResponse.LCPD
     Public Class Debug
         Inherits Script
+        Public Sub New()
+            ObjectVars.lcpddebug = Me
+        End Sub
         ''' <summary>
         ''' Recovery helper: fades in, unfreezes the player, returns control, drops the attached
         ''' board if any and restores health to 100.

@@ -30,6 +30,10 @@ Public Class Disarm
     Private coparveh As Vehicle
     Dim group As Group = Player.Group
 
+    Public Sub New()
+        ObjectVars.lcpddisarm = Me
+    End Sub
+
     Public Sub funtionNameD()
         Try
             Dim p As Ped = lcpdFunc.getclosestped(3.0F)

@@ -30,7 +30,8 @@ Namespace FirstResponse.LCPD
         End Sub
 
         Private Sub LightScript_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Tick
-
+            ' Set here, not in New: CSharp.Example creates another Flashlight, which never ticks.
+            ObjectVars.lcpdflash = Me
             If GlobalVars.flashlon Then
                 ' Only these three weapon types keep the light on; drawing any other weapon
                 ' switches the flashlight off, so the player must toggle it again.

@@ -28,6 +28,7 @@ Public Class Frisk
     ''' Ticks every 500 ms, so the tick counters below count half seconds.
     ''' </summary>
     Sub New()
+        ObjectVars.lcpdFrisk = Me
         interval = 500
     End Sub
 

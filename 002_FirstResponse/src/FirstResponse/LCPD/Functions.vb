@@ -788,7 +788,24 @@ Public Class Functions
         LCPDdrawswitch = 1
     End Sub
 
+    ''' <summary>
+    ''' The mod's start, on this script's first tick. lcpdFunc is set here, not in New, because
+    ''' CSharp's medic backup may create another Functions, which never ticks.
+    ''' </summary>
+    Private Sub StartUp()
+        ObjectVars.lcpdFunc = Me
+        GlobalVars.Hardcore = IsHardcoreMode()
+        GlobalVars.sylaliaServicesUsername = Settings.GetValueString("USERNAME", "SERVICES", "")
+        GlobalVars.sylaliaServicesPassword = Settings.GetValueString("PASSWORD", "SERVICES", "")
+        GlobalVars.sylaliaServicesEnabled = Settings.GetValueBool("ENABLED", "SERVICES", False)
+        Callouts.enabled = Settings.GetValueBool("CALLOUTS", "OTHER", True)
+        GlobalVars.spawnCoordsLoadSuccess = loadcoordsfromresources(1, GlobalVars.spawnCoordsBroker, GlobalVars.spawnHeadingBroker) = 0 And loadcoordsfromresources(2, GlobalVars.spawnCoordsAlderney, GlobalVars.spawnHeadingAlderney) = 0 And loadcoordsfromresources(3, GlobalVars.spawnCoordsAlgonquin, GlobalVars.spawnHeadingAlgonquin) = 0 And loadcoordsfromresources(4, GlobalVars.spawnCoordsBohan, GlobalVars.spawnHeadingBohan) = 0
+        Statistics.prepareStatistics()
+        CheckBanned()
+    End Sub
+
     Private Sub drawtext_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Tick
+        If ObjectVars.lcpdFunc IsNot Me Then StartUp()
         Interval = 2000
 
         If LCPDdrawswitch = 1 Then

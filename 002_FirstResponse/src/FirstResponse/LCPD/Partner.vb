@@ -16,6 +16,10 @@ Namespace FirstResponse.LCPD
         Dim pa As Ped
         Dim paa As Ped
 
+        Public Sub New()
+            ObjectVars.lcpdpartner = Me
+        End Sub
+
         Public Sub Attackped()
             pa = GlobalVars.partner
             If Not Exists(pa) Then Return

@@ -35,6 +35,24 @@ Public Class PullOver
     Private checkp As Checkpoint
     Private check1 As Checkpoint
 
+    Public Sub New()
+        ObjectVars.lcpdPull = Me
+        Interval = 500
+        pc = Player.Character
+        checkp = New Checkpoint
+        check1 = New Checkpoint
+        Instruction0 = Resources.GetTexture("introtext.png")
+        Instruction1 = Resources.GetTexture("option1.png")
+        Instruction2 = Resources.GetTexture("option2.png")
+        Instruction3 = Resources.GetTexture("option3.png")
+        Instruction4 = Resources.GetTexture("option4.png")
+        ' The car ahead is looked for 10 units in front, it pulls over to its right, and the
+        ' player parks 7 units behind it.
+        pvec1 = New Vector3(0, 10, 0)
+        vecsideval = New Vector3(4, 0, 0)
+        pvec3val = New Vector3(0, -7, 0)
+    End Sub
+
     Public Sub Pull()
         Try
             ' Nothing happens while a chase is running.

@@ -9,6 +9,10 @@ Namespace FirstResponse.LCPD
         Public states As Integer = 0
         Private hasaskedtoleavevehicle As Boolean = False
 
+        Public Sub New()
+            ObjectVars.lcpdStart = Me
+        End Sub
+
         ''' <summary>
         ''' Toggles duty. OnDuty 0 starts going on duty, and any other value goes off duty.
         ''' </summary>

@@ -27,6 +27,7 @@ Namespace FirstResponse.LCPD
 
        
         Sub New()
+            ObjectVars.lcpdVarious = Me
             ' The tick runs every 600 ms.
             Interval = 600
         End Sub

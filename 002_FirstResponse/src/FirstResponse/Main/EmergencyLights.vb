@@ -43,6 +43,7 @@ Public Class EmergencyLights
     Dim backleft As New Light
 
     Public Sub New()
+        ObjectVars.EmergencyLights = Me
         Interval = 10
     End Sub
 

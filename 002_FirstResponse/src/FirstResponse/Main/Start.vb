@@ -5,6 +5,25 @@ Namespace FirstResponse.Main
 Public Class Start
     Inherits Script
 
+    Public Sub New()
+        BindKey(Settings.GetValueKey("Duty|Toggle", "CONTROLS", Keys.F9), AddressOf Duty)
+    End Sub
+
+    ''' <summary>
+    ''' Toggles duty. A new choice of model binds the selection keys here until the tick frees them.
+    ''' </summary>
+    Private Sub Duty()
+        Dim choosing As Boolean = Action_Duty.skin Or Action_Duty.car
+        lcpdStart.GoOnDuty()
+        If Action_Duty.skin AndAlso Not choosing Then
+            BindKey(Keys.Right, AddressOf lcpdFunc.ToggleRight)
+            BindKey(Keys.Left, AddressOf lcpdFunc.ToggleLeft)
+            BindKey(Keys.Up, AddressOf lcpdFunc.ToggleCar)
+            BindKey(Keys.Down, AddressOf lcpdFunc.ToggleOff)
+            BindKey(Keys.Y, AddressOf lcpdFunc.TogglePartner)
+        End If
+    End Sub
+
     Private Sub GoOnDutyFunction_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
         ' The first tick runs at the default interval; every tick after that runs at 250 ms.
         Me.Interval = 250

@@ -3,11 +3,11 @@ namespace AdvancedHookManaged
     /// <summary>
     /// Refers to a character only by its handle, stored unchecked.
     /// </summary>
-    public class Ped
+    public class APed
     {
         private int pHandle;
 
-        public Ped(int handle)
+        public APed(int handle)
         {
             pHandle = handle;
         }
@@ -15,6 +15,11 @@ namespace AdvancedHookManaged
         public int Get()
         {
             return pHandle;
+        }
+
+        public void TaskMedicTreatInjuredPed(APed otherMedic, AVehicle ambulance)
+        {
+            AdvancedHook.Hook.TaskMedicTreatInjuredPed(pHandle, otherMedic.Get(), ambulance.Get());
         }
     }
 }
