@@ -6,7 +6,8 @@ Public Class Start
     Inherits Script
 
     Public Sub New()
-        BindKey(Settings.GetValueKey("Duty|Toggle", "CONTROLS", Keys.F9), AddressOf Duty)
+        Dim k As Keys = Settings.GetValueKey("Duty|Toggle", "CONTROLS", Keys.F9)
+        BindKey(k And Keys.KeyCode, (k And Keys.Shift) = Keys.Shift, (k And Keys.Control) = Keys.Control, (k And Keys.Alt) = Keys.Alt, AddressOf Duty)
     End Sub
 
     ''' <summary>

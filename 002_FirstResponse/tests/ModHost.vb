@@ -1,0 +1,50 @@
+' Test helper: starts the mod in the script-host stand-in, in a fresh game folder, with the mod's shared state reset.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module ModHost
+    Private ReadOnly ModAssembly As Reflection.Assembly = GetType(ObjectVars).Assembly
+    Private snapshot As List(Of KeyValuePair(Of Reflection.FieldInfo, Object))
+
+    ''' <summary>Starts a new host with the mod loaded; ini lines ("SECTION|KEY=VALUE") override the shipped settings.</summary>
+    Public Function StartMod(ParamArray iniOverrides As String()) As Host
+        ResetSharedState()
+        Dim folder = Path.Combine(Path.GetTempPath(), "fr-tests", Guid.NewGuid().ToString("N"))
+        Dim scripts = Path.Combine(folder, "scripts")
+        Directory.CreateDirectory(Path.Combine(scripts, "LCPDFR", "Audio"))
+        For Each wav In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LCPDFR", "Audio"))
+            File.Copy(wav, Path.Combine(scripts, "LCPDFR", "Audio", Path.GetFileName(wav)))
+        Next
+        Dim ini = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FirstResponse.ini")).ToList()
+        For Each o In iniOverrides
+            Dim section = "[" & o.Substring(0, o.IndexOf("|"c)) & "]"
+            Dim keyValue = o.Substring(o.IndexOf("|"c) + 1)
+            Dim at = ini.FindIndex(Function(l) l.StartsWith(keyValue.Substring(0, keyValue.IndexOf("="c) + 1)))
+            If at >= 0 Then ini(at) = keyValue Else ini.Insert(ini.IndexOf(section) + 1, keyValue)
+        Next
+        File.WriteAllLines(Path.Combine(scripts, "FirstResponse.ini"), ini)
+        Process.Start("ln", "-s scripts """ & Path.Combine(folder, "Scripts") & """").WaitForExit()
+        Dim host As New Host(folder)
+        host.LoadScripts(ModAssembly, Path.Combine(scripts, "FirstResponse.net.dll"))
+        host.Wait(500)
+        Return host
+    End Function
+
+    ''' <summary>True when a line printed since the host started contains the text.</summary>
+    Public Function Saw(host As Host, text As String) As Boolean
+        Return host.Log.Any(Function(l) l.Contains(text))
+    End Function
+
+    Private Sub ResetSharedState()
+        If snapshot Is Nothing Then
+            snapshot = New List(Of KeyValuePair(Of Reflection.FieldInfo, Object))
+            For Each t In ModAssembly.GetTypes()
+                For Each f In t.GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+                    If Not f.IsLiteral AndAlso Not f.IsInitOnly AndAlso Not t.ContainsGenericParameters Then snapshot.Add(New KeyValuePair(Of Reflection.FieldInfo, Object)(f, f.GetValue(Nothing)))
+                Next
+            Next
+        End If
+        For Each kv In snapshot
+            kv.Key.SetValue(Nothing, kv.Value)
+        Next
+    End Sub
+End Module
