@@ -4,7 +4,7 @@
 # Afterwards the installed mod runs in the script-host stand-in with: ./start-installer.sh run
 set -e
 cd "$(dirname "$0")"
-export MONO_IOMAP=all
+export MONO_IOMAP=all ALSA_CONFIG_PATH="$PWD/stubs/ScriptHookDotNet/asound.conf"
 dotnet build 003_VelsaVanUI/src/VelsaVanUI.csproj -nologo -v q -clp:ErrorsOnly >&2
 dotnet build stubs/WindowsSetup/WindowsSetup.csproj -nologo -v q -clp:ErrorsOnly >&2
 dotnet build stubs/WebServices/WebServices.csproj -nologo -v q -clp:ErrorsOnly >&2

@@ -5,5 +5,5 @@ set -e
 cd "$(dirname "$0")"
 dotnet build 002_FirstResponse/src/App.vbproj -nologo -v q -clp:ErrorsOnly >&2
 rm -rf out/game && stubs/ScriptHookDotNet/lay-game-folder.sh out/game
-export MONO_IOMAP=all
+export MONO_IOMAP=all ALSA_CONFIG_PATH="$PWD/stubs/ScriptHookDotNet/asound.conf"
 exec mono out/game/ScriptHookDotNet.exe out/game
