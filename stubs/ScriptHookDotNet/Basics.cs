@@ -130,14 +130,21 @@ namespace GTA
         public void DrawSprite(Texture texture, RectangleF rect, Color color) => Lines.Add("[sprite] " + (texture?.Name ?? "(no texture)") + " at " + R(rect) + " " + color.Name);
     }
 
+    /// <summary>Prints itself when it goes on, moves while on, or goes off.</summary>
     public class Light
     {
-        public Vector3 Position { get; set; }
+        Vector3 position; bool enabled; string shown = "off";
+        public Vector3 Position { get => position; set { position = value; Show(); } }
         public Color Color { get; set; }
         public float Range { get; set; }
         public float Intensity { get; set; }
-        public bool Enabled { get; set; }
+        public bool Enabled { get => enabled; set { enabled = value; Show(); } }
         public void Disable() => Enabled = false;
+        void Show()
+        {
+            string s = enabled ? "on at " + position : "off";
+            if (s != shown) Host.Current.Print("light", (shown = s) == "off" ? "off at " + position : s);
+        }
     }
 
     /// <summary>Prints itself whenever what the player sees of it changes.</summary>

@@ -30,7 +30,7 @@ namespace GTA
             Handle = Host.Current.NextHandle(); Model = model; this.position = position; Health = health;
         }
         public override bool Exists() => !deleted;
-        public void NoLongerNeeded() => isRequiredForMission = false;
+        public void NoLongerNeeded() { isRequiredForMission = false; Host.Current.Print("world", this + " no longer needed"); }
         public virtual void Delete() => Host.Current.Remove(this);
         public Vector3 GetOffsetPosition(Vector3 o)
         {
@@ -166,7 +166,7 @@ namespace GTA
         public Ped Character { get; }
         public Group Group { get; }
         public Vehicle LastVehicle { get; internal set; }
-        public Model Model { get => Character.Model; set => Character.Model = value; }
+        public Model Model { get => Character.Model; set { Character.Model = value; Character.Skin.Template = new SkinTemplate(); } }
         public bool CanControlCharacter { get; set; } = true;
         public int Money { get; set; }
         public int WantedLevel { get; set; }
@@ -261,7 +261,7 @@ namespace GTA
         public void SwapWeapon(Weapon w) => Add("SwapWeapon", w);
         public void EnterVehicle(Vehicle v, VehicleSeat seat) => Add("EnterVehicle", v, seat);
         public void LeaveVehicle() => Add("LeaveVehicle");
-        public void LeaveVehicle(Vehicle v, bool closeDoor) => Add("LeaveVehicle", v);
+        public void LeaveVehicle(Vehicle v, bool closeDoor) { Add("LeaveVehicle", v); ped?.LeaveVehicle(); }
         public void DriveTo(Vector3 target, float speed, bool obeyTraffic, bool allowOffroad) => Add("DriveTo", target);
         public void DriveTo(Ped target, float speed, bool obeyTraffic, bool allowOffroad) => Add("DriveTo", target);
         public void CruiseWithVehicle(Vehicle v, float speed, bool obeyTraffic) => Add("CruiseWithVehicle", v);

@@ -51,8 +51,11 @@ namespace GTA
             }
         }
         internal int NextHandle() => ++handles;
+        /// <summary>While true the game makes no peds: creating one gives null.</summary>
+        public bool PedPoolFull { get; set; }
         internal T Add<T>(T e) where T : Entity
         {
+            if (PedPoolFull && e is Ped) return null;
             Entities.Add(e);
             if (Player != null) Print("world", "created " + e.Describe());
             return e;

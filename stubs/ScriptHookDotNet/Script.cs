@@ -134,7 +134,7 @@ namespace GTA
     public static class World
     {
         static Host H => Host.Current;
-        public static Ped CreatePed(Model model, Vector3 position, RelationshipGroup group) { var p = CreatePed(model, position); p.RelationshipGroup = group; return p; }
+        public static Ped CreatePed(Model model, Vector3 position, RelationshipGroup group) { var p = CreatePed(model, position); if (p != null) p.RelationshipGroup = group; return p; }
         public static Ped CreatePed(Model model, Vector3 position) => H.Add(new Ped(model, position));
         public static Ped CreatePed(Vector3 position) => CreatePed(position, Gender.Male);
         public static Ped CreatePed(Vector3 position, Gender gender)
@@ -206,7 +206,7 @@ namespace GTA.Native
                 case "CREATE_CAR": a[4].Value = World.CreateVehicle(new Model(Int(a[0])), At(a, 1)); return null;
                 case "CREATE_EMERGENCY_SERVICES_CAR_RETURN_DRIVER":
                 case "CREATE_EMERGENCY_SERVICES_CAR_THEN_WALK":
-                    if (!h.LoadedModels.Contains(Int(a[0]))) return false;
+                    if (!h.LoadedModels.Contains(Int(a[0])) || h.PedPoolFull) return false;
                     var car = World.CreateVehicle(new Model(Int(a[0])), At(a, 1));
                     Model crew = car.Model == "AMBULANCE" ? "M_Y_PMEDIC" : "M_Y_COP";
                     var driver = World.CreatePed(crew, car.Position, RelationshipGroup.Cop);
@@ -218,6 +218,7 @@ namespace GTA.Native
                 case "SWITCH_CAR_SIREN": if (veh != null) veh.SirenActive = Convert.ToBoolean(a[1].Value); return null;
                 case "IS_CAR_SIREN_ON": return veh?.SirenActive;
                 case "SET_CURRENT_CHAR_WEAPON": ped?.Weapons.Select((Weapon)Int(a[1])); return null;
+                case "TASK_PLAY_ANIM_WITH_ADVANCED_FLAGS": ped?.Animation.Play(new AnimationSet(Convert.ToString(a[2].Value)), Convert.ToString(a[1].Value), 0, 0); return null;
                 case "IS_CHAR_ARMED": return ped != null && ped.Weapons.CurrentType != Weapon.Unarmed;
                 case "IS_PED_JACKING": return ped != null && h.GameTime < ped.jackingUntil;
                 case "PRINT_STRING_WITH_LITERAL_STRING_NOW": h.Print("text", Convert.ToString(a[1].Value)); return null;

@@ -32,7 +32,17 @@ namespace WebServices
         static readonly Dictionary<string, long> counters = new[] { "chases", "arrests", "tickets", "backup", "noose", "helis", "officersdown", "accidents" }.ToDictionary(n => n, n => 0L);
         static string stable, beta;
 
+        public static readonly List<string> Lines = new List<string>();
+        static TcpListener listener;
+
         public static void Main(string[] args)
+        {
+            Start(args);
+            Thread.Sleep(Timeout.Infinite);
+        }
+
+        /// <summary>Starts listening (port 0: any free port) and returns the port; Main's arguments are the options.</summary>
+        public static int Start(params string[] args)
         {
             int port = 8642;
             for (int i = 0; i + 1 < args.Length; i += 2)
@@ -48,19 +58,24 @@ namespace WebServices
                     default: Console.Error.WriteLine("usage: WebServices.exe [--port N] [--account USER:PASSWORD]... [--ban USER]... [--stable VERSION] [--beta VERSION]"); Environment.Exit(2); break;
                 }
             }
-            var listener = new TcpListener(IPAddress.Loopback, port);
+            listener = new TcpListener(IPAddress.Loopback, port);
             listener.Start();
+            port = ((IPEndPoint)listener.LocalEndpoint).Port;
             Print("listening on 127.0.0.1:" + port);
-            while (true)
+            TcpListener l = listener;
+            new Thread(() =>
             {
-                TcpClient client = listener.AcceptTcpClient();
-                ThreadPool.QueueUserWorkItem(_ => Serve(client));
-            }
+                try { while (true) { TcpClient client = l.AcceptTcpClient(); new Thread(() => Serve(client)) { IsBackground = true }.Start(); } }
+                catch (Exception) { }
+            }) { IsBackground = true }.Start();
+            return port;
         }
+
+        public static void Stop() => listener.Stop();
 
         static void Print(string line)
         {
-            lock (counters) Console.WriteLine("[webservices] " + line);
+            lock (counters) { Console.WriteLine("[webservices] " + line); lock (Lines) Lines.Add(line); }
         }
 
         static void Serve(TcpClient client)
@@ -84,7 +99,8 @@ namespace WebServices
                 }
                 catch (Exception ex) { status = 500; body = ex.Message; }
                 byte[] data = Encoding.UTF8.GetBytes(body);
-                byte[] head = Encoding.ASCII.GetBytes("HTTP/1.1 " + status + (status == 200 ? " OK" : " Error") + "\r\nContent-Type: text/plain\r\nContent-Length: " + data.Length + "\r\nConnection: close\r\n\r\n");
+                // The body ends where the connection closes: Mono frees a connection whose response is never closed only then.
+                byte[] head = Encoding.ASCII.GetBytes("HTTP/1.1 " + status + (status == 200 ? " OK" : " Error") + "\r\nContent-Type: text/plain\r\nConnection: close\r\n\r\n");
                 stream.Write(head, 0, head.Length);
                 stream.Write(data, 0, data.Length);
             }
