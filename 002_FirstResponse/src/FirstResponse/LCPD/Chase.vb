@@ -365,7 +365,7 @@ Public Class Chase
         inprogress = False
         veh_blip.Delete()
         driver.NoLongerNeeded()
-        passenger.NoLongerNeeded()
+        If Exists(passenger) Then passenger.NoLongerNeeded()
         veh.NoLongerNeeded()
         counter = 0
         addcounter = 0
