@@ -4,10 +4,13 @@
 Public Module ModHost
     Private ReadOnly ModAssembly As Reflection.Assembly = GetType(ObjectVars).Assembly
     Private snapshot As List(Of KeyValuePair(Of Reflection.FieldInfo, Object))
+    ''' <summary>The mod's web calls go here unless a test set a proxy: a closed local port, so none leaves the machine.</summary>
+    Private ReadOnly NoServices As New Net.WebProxy("http://127.0.0.1:9")
 
     ''' <summary>Starts a new host with the mod loaded; ini lines ("SECTION|KEY=VALUE") override the shipped settings.</summary>
     Public Function StartMod(ParamArray iniOverrides As String()) As Host
         ResetSharedState()
+        If TryCast(Net.WebRequest.DefaultWebProxy, Net.WebProxy)?.Address Is Nothing Then Net.WebRequest.DefaultWebProxy = NoServices
         Dim folder = Path.Combine(Path.GetTempPath(), "fr-tests", Guid.NewGuid().ToString("N"))
         Dim scripts = Path.Combine(folder, "scripts")
         Directory.CreateDirectory(Path.Combine(scripts, "LCPDFR", "Audio"))
@@ -36,15 +39,20 @@ Public Module ModHost
 
     Private Sub ResetSharedState()
         If snapshot Is Nothing Then
+            ' The mod's web calls block pool threads; with few of them, Mono starts later calls only seconds after.
+            Threading.ThreadPool.SetMinThreads(16, 16)
             snapshot = New List(Of KeyValuePair(Of Reflection.FieldInfo, Object))
             For Each t In ModAssembly.GetTypes()
                 For Each f In t.GetFields(Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-                    If Not f.IsLiteral AndAlso Not f.IsInitOnly AndAlso Not t.ContainsGenericParameters Then snapshot.Add(New KeyValuePair(Of Reflection.FieldInfo, Object)(f, f.GetValue(Nothing)))
+                    ' lcpdFunc is kept: a web call of an earlier test may still log through it on a pool thread.
+                    If Not f.IsLiteral AndAlso Not f.IsInitOnly AndAlso Not t.ContainsGenericParameters AndAlso f.Name <> "lcpdFunc" Then snapshot.Add(New KeyValuePair(Of Reflection.FieldInfo, Object)(f, f.GetValue(Nothing)))
                 Next
             Next
         End If
         For Each kv In snapshot
             kv.Key.SetValue(Nothing, kv.Value)
+            ' Shared lists (drawn texts, the deletion list) start empty, as in a new game.
+            If TypeOf kv.Value Is Collections.IList AndAlso Not TypeOf kv.Value Is Array Then CType(kv.Value, Collections.IList).Clear()
         Next
     End Sub
 End Module
