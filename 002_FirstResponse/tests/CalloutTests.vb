@@ -17,10 +17,7 @@ Public Class CalloutTests
 
     Private Shared Function OnDuty(ParamArray ini As String()) As Host
         Dim host = StartMod(ini)
-        For Each k In {Keys.F9, Keys.Right, Keys.Up, Keys.Right, Keys.Down}
-            host.Press(k) : host.Wait(500)
-        Next
-        host.Wait(14500)
+        GoOnDuty(host)
         Return host
     End Function
 

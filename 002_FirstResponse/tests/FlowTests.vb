@@ -4,10 +4,7 @@ Public Class FlowTests
 
     Private Shared Function OnDuty() As Host
         Dim host = StartMod(NoCallouts)
-        For Each k In {Keys.F9, Keys.Right, Keys.Up, Keys.Right}
-            Tap(host, k, 500)
-        Next
-        Tap(host, Keys.Down, 15000)
+        GoOnDuty(host)
         Return host
     End Function
 

@@ -32,6 +32,15 @@ Public Module ModHost
         Return host
     End Function
 
+    ''' <summary>Goes on duty with the keys: a model, a car, done.</summary>
+    Public Sub GoOnDuty(host As Host)
+        For Each k In {Keys.F9, Keys.Right, Keys.Up, Keys.Right}
+            host.Press(k) : host.Wait(500)
+        Next
+        host.Press(Keys.Down) : host.Wait(15000)
+        Assert.Equal(1, GlobalVars.OnDuty)
+    End Sub
+
     ''' <summary>True when a line printed since the host started contains the text.</summary>
     Public Function Saw(host As Host, text As String) As Boolean
         Return host.Log.Any(Function(l) l.Contains(text))

@@ -44,15 +44,6 @@ Public Class ServicesTests
         Return condition()
     End Function
 
-    Private Shared Sub GoOnDuty(host As Host)
-        host.Press(Keys.F9) : host.Wait(500)
-        host.Press(Keys.Right) : host.Wait(500)
-        host.Press(Keys.Up) : host.Wait(500)
-        host.Press(Keys.Right) : host.Wait(500)
-        host.Press(Keys.Down) : host.Wait(15000)
-        Assert.Equal(1, GlobalVars.OnDuty)
-    End Sub
-
     <Fact>
     Public Sub AnonymousStatisticsAreSentAtStart()
         Serve()
