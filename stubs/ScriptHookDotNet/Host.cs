@@ -264,7 +264,7 @@ namespace GTA
 
     static class HostProgram
     {
-        /// <summary>mono ScriptHookDotNet.exe GAMEFOLDER: loads GAMEFOLDER/scripts/*.net.dll, then reads commands, one a line.</summary>
+        /// <summary>mono ScriptHookDotNet.exe GAMEFOLDER: loads GAMEFOLDER/scripts/*.net.dll, lets a second of game time pass, then reads commands, one a line.</summary>
         static void Main(string[] args)
         {
             var folder = Path.GetFullPath(args.Length > 0 ? args[0] : ".");
@@ -273,6 +273,8 @@ namespace GTA
             var scripts = Path.Combine(folder, "scripts");
             if (Directory.Exists(scripts))
                 foreach (var f in Directory.GetFiles(scripts, "*.net.dll")) host.LoadScripts(f);
+            // As in the game, the scripts run their first second before a player can press a key.
+            host.Wait(1000);
             string line;
             while ((line = System.Console.ReadLine()) != null && host.Run(line)) { }
         }
