@@ -63,9 +63,10 @@ namespace WebServices
             port = ((IPEndPoint)listener.LocalEndpoint).Port;
             Print("listening on 127.0.0.1:" + port);
             TcpListener l = listener;
+            // A connection that fails (a client that closes or resets it early) ends alone; the server goes on.
             new Thread(() =>
             {
-                try { while (true) { TcpClient client = l.AcceptTcpClient(); new Thread(() => Serve(client)) { IsBackground = true }.Start(); } }
+                try { while (true) { TcpClient client = l.AcceptTcpClient(); new Thread(() => { try { Serve(client); } catch (Exception e) { Print("connection ended: " + e.Message); } }) { IsBackground = true }.Start(); } }
                 catch (Exception) { }
             }) { IsBackground = true }.Start();
             return port;
