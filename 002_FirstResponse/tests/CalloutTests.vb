@@ -120,6 +120,9 @@ Public Class CalloutTests
         host.SetHealth(State(Of List(Of Ped))("Mugging", "criminals")(0), 0) : host.Wait(500)
         Assert.True(Saw(host, "The suspect died."))
         Assert.Equal(Callouts.eMissionState.Off, Callouts.missionState)
+        ' Near the origin, only a spawn point at (0, 0, 0) would be in reach.
+        host.Move(New Vector3(-100, -100, 0)) : Start(host, Callouts.eMissionState.Mugging)
+        Assert.False(Saw(host, " at 0, 0, 0 heading"))
     End Sub
 
     <Fact>
