@@ -28,10 +28,11 @@ Public Class FlowTests
         Return World.CreatePed("M_Y_STREET_04", host.Player.Character.GetOffsetPosition(New Vector3(0, 2, 0)))
     End Function
 
-    ' Arrest on foot: the ped stops and the player walks in front of it.
+    ' Arrest on foot: the ped stops and is held, and the player walks in front of it.
     Private Shared Function StopPed(host As Host) As Ped
         Dim ped = NewPed(host)
         host.Press(Keys.H, alt:=True) : host.Wait(6000)
+        Assert.Contains("Wait -1", ped.Task.Given)
         host.Move(ped.GetOffsetPosition(New Vector3(0, 1.1F, 0))) : host.Wait(1000)
         Return ped
     End Function

@@ -89,6 +89,7 @@ Public Class Arrest
                                                 ' entering a vehicle is sent to the gunpoint arrest
                                                 ' instead.
                                                 If ap.isInCombat = False AndAlso ap.isInMeleeCombat = False AndAlso ap.isShooting = False AndAlso ap.isInVehicle() = False AndAlso ap.isGettingIntoAVehicle = False Then
+                                                    myc = 0
                                                     ast = AllStates.nar1
                                                     ArrestP1 = ap
                                                 Else
