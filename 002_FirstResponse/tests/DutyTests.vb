@@ -1,7 +1,8 @@
 Public Class DutyTests
     Private Shared Function OnDuty(Optional partner As Boolean = False) As Host
         Dim host = StartMod("OTHER|CALLOUTS=False")
-        For Each k In {Keys.F9, Keys.Right, Keys.Up, Keys.Right, Keys.Down}
+        host.Press(Keys.P, alt:=True) : host.Wait(500)
+        For Each k In {Keys.Right, Keys.Up, Keys.Right, Keys.Down}
             host.Press(k) : host.Wait(500)
         Next
         host.Wait(2500)
@@ -22,7 +23,7 @@ Public Class DutyTests
     <Fact>
     Public Sub GoingOnDutyPutsThePlayerInTheChosenPoliceCar()
         Dim host = StartMod()
-        host.Press(Keys.F9) : host.Wait(500)
+        host.Press(Keys.P, alt:=True) : host.Wait(500)
         host.Press(Keys.Right) : host.Wait(500)
         host.Press(Keys.Up) : host.Wait(500)
         host.Press(Keys.Right) : host.Wait(500)
@@ -41,7 +42,7 @@ Public Class DutyTests
     Public Sub GoingOffDutyRestoresTheLookAndDeletesThePoliceCar()
         Dim host = OnDuty()
         Dim car = Action_Duty.pcopcar
-        host.Press(Keys.F9) : host.Wait(500)
+        host.Press(Keys.P, alt:=True) : host.Wait(500)
         Assert.Equal(0, GlobalVars.OnDuty)
         Assert.Equal("PLAYER", host.Player.Model.ToString())
         Assert.Same(Action_Duty.SavedSkin, host.Player.Character.Skin.Template)

@@ -76,9 +76,9 @@ Public Class FlowTests
     Private Shared Function Fleeing(host As Host) As Ped
         Dim driver = CarAhead(host)
         For i = 1 To 40
-            host.Press(Keys.P, alt:=True)
+            host.Press(Keys.S, alt:=True)
             If onchase Then Exit For
-            host.Press(Keys.P, alt:=True)
+            host.Press(Keys.S, alt:=True)
         Next
         Assert.True(onchase)
         Return driver
@@ -89,7 +89,7 @@ Public Class FlowTests
         For i = 1 To 10
             Dim host = OnDuty()
             CarAhead(host)
-            host.Press(Keys.P, alt:=True)
+            host.Press(Keys.S, alt:=True)
             If PullState = AllStates.POStage1 Then Return host
         Next
         Return Nothing
@@ -236,15 +236,15 @@ Public Class FlowTests
     <Fact>
     Public Sub TrafficStopRefusalsAndCancel()
         Dim host = Stopped()
-        host.Press(Keys.P, alt:=True)
+        host.Press(Keys.S, alt:=True)
         Assert.Equal(AllStates.Off, PullState)
         SawAll(host, "Traffic stop cancelled.")
         host.Exit() : World.CreateVehicle("SULTAN", host.Player.Character.Position)
-        host.Enter() : host.Press(Keys.P, alt:=True) : host.Exit()
+        host.Enter() : host.Press(Keys.S, alt:=True) : host.Exit()
         SawAll(host, "You must be in a law enforcement vehicle to use this feature")
-        Tap(host, Keys.F9, 500)
+        host.Press(Keys.P, alt:=True) : host.Wait(500)
         World.CreateVehicle("POLICE", host.Player.Character.Position)
-        host.Enter() : host.Press(Keys.P, alt:=True)
+        host.Enter() : host.Press(Keys.S, alt:=True)
         SawAll(host, "You must be on duty to use this")
         Assert.Equal(AllStates.Off, PullState)
     End Sub

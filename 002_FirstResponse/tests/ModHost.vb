@@ -34,7 +34,8 @@ Public Module ModHost
 
     ''' <summary>Goes on duty with the keys: a model, a car, done.</summary>
     Public Sub GoOnDuty(host As Host)
-        For Each k In {Keys.F9, Keys.Right, Keys.Up, Keys.Right}
+        host.Press(Keys.P, alt:=True) : host.Wait(500)
+        For Each k In {Keys.Right, Keys.Up, Keys.Right}
             host.Press(k) : host.Wait(500)
         Next
         host.Press(Keys.Down) : host.Wait(15000)

@@ -196,7 +196,7 @@ public class InterfaceTests : IDisposable
         Assert.Equal(ui.guid, File.ReadAllText(Path.Combine(scripts, "LCPDFR", "GUID")));
         Assert.Equal("0.95 RC2-R2", File.ReadAllText(Path.Combine(scripts, "LCPDFR", "InstalledVersion.txt")));
         string[] ini = File.ReadAllLines(Path.Combine(scripts, "FirstResponse.ini"));
-        Assert.Subset(new HashSet<string>(ini), new HashSet<string> { "HARDCORE=False", "CALLOUTS=True", "USERNAME=cop", "PASSWORD=secret", "ENABLED=True" });
+        Assert.Subset(new HashSet<string>(ini), new HashSet<string> { "HARDCORE=False", "CALLOUTS=True", "USERNAME=cop", "PASSWORD=secret", "ENABLED=True", "Duty|Toggle=Alt+P" });
 
         Click("Finish");
         Assert.True(ui.IsDisposed);

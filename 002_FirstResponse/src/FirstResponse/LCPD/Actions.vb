@@ -16,7 +16,7 @@ Public Class Actions
         Bind("Lights|Mode", Keys.Alt Or Keys.L, Sub() ObjectVars.EmergencyLights.ToggleMode())
         Bind("Flashlight|Toggle", Keys.Alt Or Keys.G, Sub() lcpdflash.ToggleLight())
         Bind("Arrest|Arrest", Keys.Alt Or Keys.H, Sub() lcpdArrest.arr())
-        Bind("Traffic|PullOver", Keys.Alt Or Keys.P, Sub() lcpdPull.Pull())
+        Bind("Traffic|PullOver", Keys.Alt Or Keys.S, Sub() lcpdPull.Pull())
         Bind("Frisk|Frisk", Keys.Alt Or Keys.F, Sub() lcpdFrisk.FriskPed())
         Bind("Disarm|Disarm", Keys.Alt Or Keys.D, Sub() lcpddisarm.funtionNameD())
         Bind("Trunk|Restock", Keys.Alt Or Keys.T, Sub() lcpdboot.Disarm())

@@ -6,7 +6,7 @@ Public Class Start
     Inherits Script
 
     Public Sub New()
-        Dim k As Keys = Settings.GetValueKey("Duty|Toggle", "CONTROLS", Keys.F9)
+        Dim k As Keys = Settings.GetValueKey("Duty|Toggle", "CONTROLS", Keys.Alt Or Keys.P)
         BindKey(k And Keys.KeyCode, (k And Keys.Shift) = Keys.Shift, (k And Keys.Control) = Keys.Control, (k And Keys.Alt) = Keys.Alt, AddressOf Duty)
     End Sub
 
