@@ -156,6 +156,8 @@ Public Class DutyTests
         far.Weapons.Glock.Ammo = 17
         host.Press(Keys.D, alt:=True) : host.Wait(2000)
         Assert.Equal(Weapon.Handgun_Glock, far.Weapons.CurrentType)
+        ' A crowd of eleven others around the player does not stop it.
+        For n = 1 To 11 : World.CreatePed("M_Y_STREET_04", pc.GetOffsetPosition(New Vector3(1, 2, 0))) : Next
         Dim near = World.CreatePed("M_Y_STREET_04", pc.GetOffsetPosition(New Vector3(0, 2, 0)))
         near.Weapons.Glock.Ammo = 17
         host.Press(Keys.D, alt:=True) : host.Wait(2000)

@@ -91,7 +91,7 @@ Public Class ServicesTests
 
     <Fact>
     Public Sub BanCheckAtStart()
-        Serve("--ban", "t6banned")
+        Serve("--ban", "t6+banned")
         Dim host = StartMod("SERVICES|USERNAME=t6clear")
         Assert.True(Until(host, Function() ServerSaw("ban check of 't6clear': clear")))
         host.Wait(2000)
@@ -99,7 +99,7 @@ Public Class ServicesTests
         Dim bannedFile = Path.Combine(host.GameFolder, "scripts", "LCPDFR", "banned")
         Assert.False(File.Exists(bannedFile))
         ' Banned: no more game time passes here, as Main.Start's tick would end the process.
-        GlobalVars.sylaliaServicesUsername = "t6banned"
+        GlobalVars.sylaliaServicesUsername = "t6+banned"
         ObjectVars.lcpdFunc.CheckBanned()
         Assert.True(Until(Nothing, Function() GlobalVars.sylaliaBanned))
         Assert.True(File.Exists(bannedFile))

@@ -51,6 +51,7 @@ Public Class Statistics
         End Try
         Dim sr As New StreamReader(response.GetResponseStream())
         Dim output As String = sr.ReadToEnd()
+        response.Close()
         ' Only a body of exactly "OK" counts as success.
         If output = "OK" Then
             lcpdFunc.AppendLog("Anonymous usage statistics sent!", "ASTATS")

@@ -41,6 +41,7 @@ Namespace CSharp.LCPD
                             AGame.PrintText("Medical assistance unavailable at this time")
                         Catch ex As Exception
                         End Try
+                        Exit Sub
                     End Try
 
                     Try

@@ -113,7 +113,7 @@ Public Class Functions
         Next
 
         If spawnPosCount > 0 Then
-            Dim randomIndex As Integer = ObjectVars.lcpdFunc.GenerateRandomValue(spawnPosCount - 1, 0)
+            Dim randomIndex As Integer = ObjectVars.lcpdFunc.GenerateRandomValue(spawnPosCount, 0)
             spawnCoords = spawnPositions(randomIndex)
             spawnHeading = spawnHeadings(randomIndex)
             Return 0
@@ -213,6 +213,7 @@ Public Class Functions
             If Exists(p) AndAlso p <> Player.Character Then
                 currentPedIndex = currentPedIndex + 1
                 pedCount = pedCount + 1
+                If currentPedIndex + 1 >= pedArray.Length Then ReDim Preserve pedArray(currentPedIndex + 1)
                 pedArray(currentPedIndex) = p
             End If
         Next
@@ -265,7 +266,7 @@ Public Class Functions
 
     Public Sub Liveries(ByVal car As Vehicle)
         If Exists(car) Then
-            Dim livery As Integer = ObjectVars.lcpdFunc.GenerateRandomValue(0, 4)
+            Dim livery As Integer = ObjectVars.lcpdFunc.GenerateRandomValue(4, 0)
             Native.Function.Call("SET_CAR_LIVERY", car, livery)
         End If
     End Sub
@@ -459,7 +460,7 @@ Public Class Functions
     Public Sub Shoot(ByVal p As Ped)
         p.Weapons(Weapon.Pistol_Glock).Ammo = 30000
 
-        p.Task.ShootAt(p, ShootMode.ShootCharExtended, 2500)
+        p.Task.ShootAt(Player.Character, ShootMode.ShootCharExtended, 2500)
     End Sub
     Public Sub DeflateTyresInArea(ByVal p As Vector3)
         For Each cv In World.GetVehicles(p, 5.0F)
@@ -685,7 +686,7 @@ Public Class Functions
 
                 Dim ncCreated As Boolean = False
                 If Exists(Game.GetWaypoint()) Then
-                    target = Game.GetWaypoint().Position
+                    If i = 0 Then target = Game.GetWaypoint().Position
                     If World.GetNextPositionOnPavement(target).DistanceTo(target) < World.GetNextPositionOnStreet(target).DistanceTo(target) Then
                         Native.Function.Call("REQUEST_MODEL", spawnerModel)
                         ncCreated = Native.Function.Call(Of Boolean)("CREATE_EMERGENCY_SERVICES_CAR_THEN_WALK", spawnerModel, World.GetNextPositionOnPavement(target).X, World.GetNextPositionOnPavement(target).Y, World.GetNextPositionOnPavement(target).Z, copCarPointer, copDriverPointer, copBuddyPointer)
@@ -694,7 +695,7 @@ Public Class Functions
                         ncCreated = Native.Function.Call(Of Boolean)("CREATE_EMERGENCY_SERVICES_CAR_THEN_WALK", spawnerModel, World.GetNextPositionOnStreet(target).X, World.GetNextPositionOnStreet(target).Y, World.GetNextPositionOnStreet(target).Z, copCarPointer, copDriverPointer, copBuddyPointer)
                     End If
                 Else
-                    target = Game.LocalPlayer.Character.Position
+                    If i = 0 Then target = Game.LocalPlayer.Character.Position
                     If World.GetNextPositionOnPavement(target).DistanceTo(target) < World.GetNextPositionOnStreet(target).DistanceTo(target) Then
                         Native.Function.Call("REQUEST_MODEL", spawnerModel)
                         ncCreated = Native.Function.Call(Of Boolean)("CREATE_EMERGENCY_SERVICES_CAR_THEN_WALK", spawnerModel, World.GetNextPositionOnPavement(target).X, World.GetNextPositionOnPavement(target).Y, World.GetNextPositionOnPavement(target).Z, copCarPointer, copDriverPointer, copBuddyPointer)
@@ -951,6 +952,7 @@ Public Class Functions
             Dim webResponse As WebResponse = webRequest.GetResponse()
             Dim webStream As System.IO.StreamReader = New System.IO.StreamReader(webResponse.GetResponseStream())
             Dim latestUpdate As String = webStream.ReadToEnd()
+            webResponse.Close()
             If latestUpdate <> GlobalVars.LCPDVersion Then
                 updateText.Text = "A new version is available: " + latestUpdate
             End If
@@ -1064,8 +1066,8 @@ Public Class Functions
             ElseIf Player.Model = "M_Y_Clubfit" Then
                 GlobalVars.partner = World.CreatePed("M_Y_Clubfit", Player.LastVehicle.Position.Around(10.0F), RelationshipGroup.Cop)
                 If Exists(GlobalVars.partner) Then
-                    Native.Function.Call("SET_CHAR_COMPONENT_VARIATION", Player.Character, 1, 1, 0)
-                    Player.Character.Voice = "M_Y_COP_BLACK"
+                    Native.Function.Call("SET_CHAR_COMPONENT_VARIATION", GlobalVars.partner, 1, 1, 0)
+                    GlobalVars.partner.Voice = "M_Y_COP_BLACK"
                     GlobalVars.partner.WarpIntoVehicle(Player.LastVehicle, VehicleSeat.AnyPassengerSeat)
                     ObjectVars.lcpdFunc.setupcop(GlobalVars.partner)
                     GlobalVars.partner.WillUseCarsInCombat = True
@@ -1167,6 +1169,7 @@ Public Class Functions
         Dim pY As Integer = Player.Character.Position.Y
         Dim pZ As Integer = Player.Character.Position.Z
         For Each o As GTA.Object In World.GetAllObjects()
+            bX = False : bY = False : bZ = False
             Dim aX As Integer = o.Position.X
             Dim aY As Integer = o.Position.Y
             Dim aZ As Integer = o.Position.Z
@@ -1224,13 +1227,14 @@ Public Class Functions
                 If GlobalVars.sylaliaServicesUsername = "" Then
                     webRequest = System.Net.WebRequest.Create("http://stats.policemod.example/cops/usagestats/endpoint.php?variable=" & variable & "&action=" & action & "&value=" & value & "&randomNumber=" & randomNumber & "&checksum=" & checksum)
                 Else
-                    webRequest = System.Net.WebRequest.Create("http://stats.policemod.example/cops/usagestats/endpoint.php?variable=" & variable & "&action=" & action & "&value=" & value & "&randomNumber=" & randomNumber & "&checksum=" & checksum & "&username=" & GlobalVars.sylaliaServicesUsername & "&password=" & GlobalVars.sylaliaServicesPassword)
+                    webRequest = System.Net.WebRequest.Create("http://stats.policemod.example/cops/usagestats/endpoint.php?variable=" & variable & "&action=" & action & "&value=" & value & "&randomNumber=" & randomNumber & "&checksum=" & checksum & "&username=" & HttpUtility.UrlEncode(GlobalVars.sylaliaServicesUsername) & "&password=" & HttpUtility.UrlEncode(GlobalVars.sylaliaServicesPassword))
 
                 End If
 
                 webresponse = webRequest.GetResponse()
                 inStream = New StreamReader(webresponse.GetResponseStream)
                 Dim response As String = inStream.ReadToEnd()
+                webresponse.Close()
                 If response = "okay" And action = "add" Then
                     ObjectVars.lcpdFunc.AppendLog("Sucessfully updated '" & variable & "' on GARROBEX Media servers.", "STATISTICS")
                 ElseIf variable = "banned" And action = "check" Then
