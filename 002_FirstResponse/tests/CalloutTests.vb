@@ -93,6 +93,17 @@ Public Class CalloutTests
         host.SetHealth(d(0), 0) : host.Wait(500)
         Assert.True(Saw(host, "The suspect died."))
         Assert.Equal(Callouts.eMissionState.Off, Callouts.missionState)
+
+        ' A dealer who dies in the middle of an arrest leaves the next arrest whole.
+        For Each dies In {True, False}
+            Start(host, Callouts.eMissionState.DrugDeal, 60)
+            d = State(Of List(Of Ped))("DrugDeal", "criminals")
+            Near(host, d(0).Position, 10) : host.SetHealth(d(1), 0) : host.Wait(500)
+            Near(host, d(0).Position, 3) : host.Aim(d(0)) : host.Wait(If(dies, 1000, 12000))
+            If dies Then host.SetHealth(d(0), 0)
+            host.Aim(Nothing) : host.Wait(500)
+        Next
+        Assert.True(Saw(host, "[speech] " & d(0).ToString() & " ARRESTED"))
     End Sub
 
     <Fact>
@@ -120,6 +131,15 @@ Public Class CalloutTests
         host.SetHealth(State(Of List(Of Ped))("Mugging", "criminals")(0), 0) : host.Wait(500)
         Assert.True(Saw(host, "The suspect died."))
         Assert.Equal(Callouts.eMissionState.Off, Callouts.missionState)
+        ' A mugger who dies in the middle of an arrest leaves the next arrest whole.
+        For Each dies In {True, False}
+            Start(host, Callouts.eMissionState.Mugging, 10)
+            m = State(Of List(Of Ped))("Mugging", "criminals")(0)
+            Near(host, m.Position, 10) : Near(host, m.Position, 3) : host.Aim(m) : host.Wait(If(dies, 1000, 12000))
+            If dies Then host.SetHealth(m, 0)
+            host.Aim(Nothing) : host.Wait(500)
+        Next
+        Assert.True(Saw(host, "[speech] " & m.ToString() & " ARRESTED"))
         ' Near the origin, only a spawn point at (0, 0, 0) would be in reach.
         host.Move(New Vector3(-100, -100, 0)) : Start(host, Callouts.eMissionState.Mugging)
         Assert.False(Saw(host, " at 0, 0, 0 heading"))
@@ -203,6 +223,13 @@ Public Class CalloutTests
         approach()
         host.SetHealth(s, 100) : host.Wait(500)
         Assert.True(Saw(host, "The suspect was killed."))
+        Assert.Equal(Callouts.eMissionState.Off, Callouts.missionState)
+
+        ' Aim lowered, he dies without firing; set to 1 health for the cops, he falls again.
+        approach()
+        host.Aim(Nothing) : host.Wait(500)
+        host.SetHealth(s, 0) : host.Wait(500) : host.SetHealth(s, 0) : host.Wait(500)
+        Assert.True(Saw(host, "The suspect used his suicide pill"))
         Assert.Equal(Callouts.eMissionState.Off, Callouts.missionState)
     End Sub
 End Class

@@ -48,7 +48,7 @@ Public Class DrugDeal
         Dim criminal As GTA.Ped = GTA.World.CreatePed(New GTA.Model("M_Y_DRUG_01"), spawnCoord, GTA.RelationshipGroup.Special)
         ' The second dealer stands 2 units along the first dealer's local Y axis, so the pair
         ' start close together.
-        Dim criminal2 As GTA.Ped = GTA.World.CreatePed(New GTA.Model("M_Y_DRUG_01"), criminal.GetOffsetPosition(New GTA.Vector3(0, 2, 0)), GTA.RelationshipGroup.Special)
+        Dim criminal2 As GTA.Ped = GTA.World.CreatePed(New GTA.Model("M_Y_DRUG_01"), If(Callouts.Exists(criminal), criminal.GetOffsetPosition(New GTA.Vector3(0, 2, 0)), spawnCoord), GTA.RelationshipGroup.Special)
         criminals.Add(criminal)
         criminals.Add(criminal2)
 
@@ -281,6 +281,7 @@ Public Class DrugDeal
             ' run.
             If missionState = eMissionState.Off Then
                 ClearAllLists()
+                i = 0
                 missionState = eMissionState.Started
             End If
             Select Case missionState

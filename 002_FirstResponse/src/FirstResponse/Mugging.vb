@@ -277,6 +277,7 @@ Public Class Mugging
         Try
             If missionState = eMissionState.Off Then
                 ClearAllLists()
+                j = 0
                 missionState = eMissionState.Started
             End If
             Select Case missionState

@@ -292,8 +292,8 @@ Namespace FirstResponse
                     Return
                 End If
                 ' Ammo was set to exactly 100 on approach, so any drop below 100 means the suspect
-                ' has fired. That ends the wait even if the player was not hit.
-                If (civilians(0).Weapons.Glock.Ammo < 100) Then
+                ' has fired. That, or his own death, ends the wait even if the player was not hit.
+                If (civilians(0).Weapons.Glock.Ammo < 100) OrElse Not civilians(0).isAliveAndWell Then
                     Exit While
                 End If
                 Game.WaitInCurrentScript(25)
