@@ -9,7 +9,11 @@ Public Class Arrest
 
     Dim cop As AnimationSet = New AnimationSet("cop")
     Dim night As AnimationSet = New AnimationSet("amb@nightclub_ext")
-    Dim pc As Ped = Player.Character
+    Private ReadOnly Property pc As Ped
+        Get
+            Return Player.Character
+        End Get
+    End Property
     Dim ap As Ped
     Dim shooting As Boolean = False
     Dim gun As Boolean = False
@@ -671,7 +675,7 @@ Public Class Arrest
             pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_b"), "stand_idle_b", 7.0F, CType(1, AnimationFlags))
             ArrestP1.Task.PlayAnimation(New AnimationSet("amb@shop_int"), "m_putwalletaway_pocket", 7.0F, CType(1, AnimationFlags))
         ElseIf (ArrestCounter > 3) Then
-            ArrestClip = World.CreateObject(New Model("amb_clipboard"), pc.Position)
+            If Not Exists(ArrestClip) Then ArrestClip = World.CreateObject(New Model("amb_clipboard"), pc.Position)
             ArrestClip.AttachToPed(pc, CType(1232, Bone), New Vector3(0, 0, 0), New Vector3(0, 0, 0))
             pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_a"), "stand_idle_a", 7.0F, CType(1, AnimationFlags))
             ArrestP1.Task.PlayAnimation(New AnimationSet("amb@wallet"), "stand_check_wallet", 7.0F, CType(1, AnimationFlags))

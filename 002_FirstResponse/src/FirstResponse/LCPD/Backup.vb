@@ -7,7 +7,11 @@ Namespace FirstResponse.LCPD
 ''' </summary>
 Public Class Backup
 Inherits Script
-    Dim pc As Ped = Player.Character 'Refers to the character of the player
+    Private ReadOnly Property pc As Ped 'Refers to the character of the player
+        Get
+            Return Player.Character
+        End Get
+    End Property
     Dim units As Int32
     Sub New()
         ObjectVars.lcpdBackup = Me

@@ -10,7 +10,11 @@ Public Class Carboot
     Inherits GTA.Script
     Private cop As New AnimationSet("cop")
     Private night As New AnimationSet("amb@nightclub_ext")
-    Private pc As Ped = Player.Character
+    Private ReadOnly Property pc As Ped
+        Get
+            Return Player.Character
+        End Get
+    End Property
     Private ap As Ped
     Private shooting As Boolean = False
     

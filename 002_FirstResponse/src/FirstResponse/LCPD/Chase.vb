@@ -86,6 +86,7 @@ Public Class Chase
                             wtdcounter = 0
 
                             Dim _weapon As Weapon
+                            passenger = Nothing
                             If Not veh.isSeatFree(VehicleSeat.RightFront) Then
                                 passenger = _veh.GetPedOnSeat(VehicleSeat.RightFront)
                                 passenger.isRequiredForMission = True
@@ -478,7 +479,7 @@ Public Class Chase
                 Dim _passenger As Native.Pointer = GetType(Ped)
 
                 Native.Function.Call("REQUEST_MODEL", Model.BasicPoliceCarModel.Hash)
-                Native.Function.Call("REQUEST_MODEL", 4.1117642E+09F)
+                Native.Function.Call("REQUEST_MODEL", New Model("M_Y_COP").Hash)
                 Native.Function.Call("CREATE_EMERGENCY_SERVICES_CAR_RETURN_DRIVER", Model.BasicPoliceCarModel.Hash, Player.Character.Position.X, Player.Character.Position.Y, Player.Character.Position.Z, _vehicle, _driver, _passenger)
 
                 Dim _copunit As Vehicle = _vehicle.Value
@@ -661,10 +662,12 @@ Public Class Chase
                                 Native.Function.Call("SET_POLICE_FOCUS_WILL_TRACK_CAR", veh, True)
 
                             Else
+                                airunit.Delete()
                                 lcpdFunc.AppendLog("Warning: Gunners not created - possible corruption of memory.", "PURSUIT")
                                 Exit Sub
                             End If
                         Else
+                            airunit.Delete()
                             lcpdFunc.AppendLog("Warning: Gunners not created - possible corruption of memory.", "PURSUIT")
                             Exit Sub
                         End If
@@ -717,14 +720,17 @@ Public Class Chase
                                 Native.Function.Call("SET_POLICE_FOCUS_WILL_TRACK_CAR", veh, True)
 
                             Else
+                                airunit2.Delete()
                                 lcpdFunc.AppendLog("Warning: Gunners not created - possible corruption of memory.", "PURSUIT")
                                 Exit Sub
                             End If
                         Else
+                            airunit2.Delete()
                             lcpdFunc.AppendLog("Warning: Gunners not created - possible corruption of memory.", "PURSUIT")
                             Exit Sub
                         End If
                     Else
+                        airunit2.Delete()
                         lcpdFunc.AppendLog("Error: Pilot non existant - possible corruption of memory.", "PURSUIT")
                         Exit Sub
                     End If

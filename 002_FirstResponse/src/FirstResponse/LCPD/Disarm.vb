@@ -14,7 +14,11 @@ Public Class Disarm
 
     Dim cop As New AnimationSet("cop")
     Dim night As New AnimationSet("amb@nightclub_ext")
-    Dim pc As Ped = Player.Character
+    Private ReadOnly Property pc As Ped
+        Get
+            Return Player.Character
+        End Get
+    End Property
     Dim ap As Ped
     Dim shooting As Boolean = False
     Dim gun As Boolean = False
@@ -73,7 +77,10 @@ Public Class Disarm
                 End If
             End If
         Catch ex As Exception
-            ' Errors are only logged under the ARREST tag. Nothing is retried.
+            ' Errors are logged under the ARREST tag and the player gets control back. Nothing is
+            ' retried.
+            Player.CanControlCharacter = True
+            Player.Character.PreventRagdoll = False
             lcpdFunc.AppendLog("Error: " + ex.Message + " Source: " + ex.Source + " TargetSite: " + ex.TargetSite.ToString + "StackTrace: " + ex.StackTrace, "ARREST")
         End Try
     End Sub

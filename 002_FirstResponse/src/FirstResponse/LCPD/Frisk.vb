@@ -15,7 +15,11 @@ Public Class Frisk
 
     Dim cop As New AnimationSet("cop")
     Dim night As New AnimationSet("amb@nightclub_ext")
-    Dim pc As Ped = Player.Character
+    Private ReadOnly Property pc As Ped
+        Get
+            Return Player.Character
+        End Get
+    End Property
     Dim ap As Ped
     Dim shooting As Boolean = False
     Dim gun As Boolean = False
@@ -69,7 +73,7 @@ Public Class Frisk
     ''' block before sets the next state.
     ''' </summary>
     Private Sub FriskPhase()
-        If FriskState = AllStates.Frisk1 Then
+        If FriskState = AllStates.Frisk1 AndAlso Exists(FriskP1) Then
             If Game.isKeyPressed(Keys.Y) Then
 
                 Dim spot As Integer = lcpdFunc.GenerateRandomValue(1, 0)
@@ -108,7 +112,7 @@ Public Class Frisk
                         End If
                         ' Fights for up to 15000 ms, then runs from the player.
                         Dim ts As New TaskSequence
-                        ts.AddTask.SwapWeapon(GTA.Weapon.Handgun_Glock)
+                        ts.AddTask.SwapWeapon(If(Hardcore, If(weapon = 1, GTA.Weapon.SMG_Uzi, GTA.Weapon.Handgun_DesertEagle), GTA.Weapon.Handgun_Glock))
                         ts.AddTask.FightAgainst(Player.Character, 15000)
                         ts.AddTask.FleeFromChar(Player.Character)
                         ts.Perform(FriskP1)
@@ -137,7 +141,7 @@ Public Class Frisk
             End If
         End If
 
-        If FriskState = AllStates.Frisk3 Then
+        If FriskState = AllStates.Frisk3 AndAlso Exists(FriskP1) Then
             FriskP1.Task.ClearAll()
             ' Wait(-1) holds the ped with no time limit.
             FriskP1.Task.Wait(-1)
@@ -182,6 +186,7 @@ Public Class Frisk
                 pc.Task.PlayAnimation(New AnimationSet("cop"), "cop_search", 1.0F, AnimationFlags.Unknown01)
                 FriskState = AllStates.Frisk4
             Else
+                counter2 = 0
                 FriskState = AllStates.Frisk5
             End If
         End If

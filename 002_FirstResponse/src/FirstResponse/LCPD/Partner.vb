@@ -10,9 +10,13 @@ Namespace FirstResponse.LCPD
         Inherits Script
 
         ''' <summary>
-        ''' Captured once, when the script is created.
+        ''' The player's character as it is now: going on duty changes the model.
         ''' </summary>
-        Dim pc As Ped = Player.Character
+        Private ReadOnly Property pc As Ped
+            Get
+                Return Player.Character
+            End Get
+        End Property
         Dim pa As Ped
         Dim paa As Ped
 

@@ -54,6 +54,7 @@ Public Class PullOver
     End Sub
 
     Public Sub Pull()
+        pc = Player.Character
         Try
             ' Nothing happens while a chase is running.
             If Not GlobalVars.onchase = True Then
@@ -239,6 +240,7 @@ Public Class PullOver
                         pc.SayAmbientSpeech("chase_solo")
                         ' The car is unfrozen before the chase starts so it can actually move.
                         GlobalVars.pulled.FreezePosition = False
+                        If Exists(checkp) Then checkp.Disable()
                         GlobalVars.pulled.NeedsToBeHotwired = True
 
                         Native.Function.Call("MARK_CAR_AS_CONVOY_CAR", GlobalVars.pulled, True)

@@ -7,7 +7,11 @@ Namespace FirstResponse.LCPD
 
         Private state3 As State = state.off
         Private ppos As Vector3
-        Dim pc As Ped = Player.Character
+        Private ReadOnly Property pc As Ped
+            Get
+                Return Player.Character
+            End Get
+        End Property
         Dim amb_coffee As GTA.Object
         Dim amb_juice_bot As GTA.Object
         Dim vb As Vehicle
@@ -140,12 +144,12 @@ Namespace FirstResponse.LCPD
                     boolc = True
                 End If
             Else
-                ' If the cup no longer exists, boolc stays True.
+                ' If the cup no longer exists, the next call takes a new one.
                 If Exists(coffeemug) Then
                     coffeemug.Detach()
                     coffeemug.NoLongerNeeded()
-                    boolc = False
                 End If
+                boolc = False
             End If
         End Sub
 
@@ -175,8 +179,8 @@ Namespace FirstResponse.LCPD
                 If Exists(radioob) Then
                     radioob.Detach()
                     radioob.NoLongerNeeded()
-                    boolr = False
                 End If
+                boolr = False
             End If
         End Sub
 

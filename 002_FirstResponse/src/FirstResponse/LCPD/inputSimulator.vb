@@ -66,13 +66,13 @@ Namespace FirstResponse.LCPD
             input(0).type = INPUT_KEYBOARD
             ' With KEY_SCANCODE set, the OS ignores vk and uses scanCode.
             input(0).flags = KEY_SCANCODE
-            ' A high byte of E0 marks an extended key. For example, E04D sets KEY_EXTENDED, and on
-            ' press only 4D goes into scanCode.
+            ' A high byte of E0 marks an extended key. For example, E04D sets KEY_EXTENDED, and
+            ' only 4D goes into scanCode.
             If ((scanCode And &HFF00) = &HE000) Then input(0).flags = input(0).flags Or KEY_EXTENDED
             If press Then
                 input(0).scanCode = CInt(scanCode) And &HFF
             Else
-                input(0).scanCode = CInt(scanCode)
+                input(0).scanCode = CInt(scanCode) And &HFF
                 input(0).flags = input(0).flags Or KEY_UP
             End If
 
