@@ -273,7 +273,7 @@ Namespace FirstResponse
 
         ''' <summary>
         ''' Blocks inside the tick through its waits. The suspect fires at the player and then dies.
-        ''' The first loop ends when either side is hit or when he fires.
+        ''' The first loop ends when either side is hit, when he fires or when he dies.
         ''' </summary>
         Private Shared Sub TargettingPlayerNoLongerTargetting()
 
