@@ -204,7 +204,10 @@ Public Class CalloutTests
                        End Sub
         approach()
         Assert.InRange(s.Position.DistanceTo(New Vector3(600, 1500, 15)), 99, 101)
-        Assert.Contains("[SUICIDAL] Unable to load coords!", File.ReadAllText("LCPDFRErrorLogging.txt"))
+        ' Read as the mod's own web calls may be appending to it.
+        Using log As New StreamReader(New FileStream("LCPDFRErrorLogging.txt", FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Assert.Contains("[SUICIDAL] Unable to load coords!", log.ReadToEnd())
+        End Using
         Assert.True(Saw(host, "Tap Y to reason with the suspect or N to threaten him."))
         Assert.True(Saw(host, """Suspect's Condition"""))
         Hold(host, Keys.Y, 15, 2, 15, 2)

@@ -22,7 +22,7 @@ Public Class Functions
     Dim versionText As DrawItem
     Dim betaText As DrawItem
     Dim updateText As DrawItem
-    Dim lockObject1 As New Object
+    Shared lockObject1 As New Object
     Dim lockObject0 As New Object
 
 
