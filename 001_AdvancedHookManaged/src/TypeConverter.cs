@@ -16,7 +16,7 @@ namespace AdvancedHookManaged
         /// </summary>
         private static object GetTypeProperty(string type, string property, object instance)
         {
-            return (object)assembly.GetType(type).GetProperty(property, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(instance, null);
+            return assembly.GetType(type).GetProperty(property, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(instance, null);
         }
 
         public static APed ConvertToAPed(object ped)

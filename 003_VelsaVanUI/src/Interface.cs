@@ -160,8 +160,7 @@ namespace VelsaVan.UI
 
         private void button1_Click(object sender, EventArgs e)
         {
-            DialogResult dr = folderChooser.ShowDialog();
-            if (dr == DialogResult.OK)
+            if (folderChooser.ShowDialog() == DialogResult.OK)
             {
                 destFolder.Text = folderChooser.SelectedPath;
             }
