@@ -25,7 +25,7 @@ Public Class DrugDeal
     ''' Counts ticks spent in Arresting. The arrest script fires at 1, 15 and 30, and the counter is
     ''' set back to 0 at 30.
     ''' </summary>
-    Private Shared i As Integer
+    Private Shared arrestTicks As Integer
 
     Private Shared criminals As New List(Of GTA.Ped)
     Private Shared crim_blips As New List(Of GTA.Blip)
@@ -238,8 +238,8 @@ Public Class DrugDeal
     Private Shared Sub Arresting()
         If IsCriminalDead(criminals(0)) Then Return
         ' Each tick adds one, so the hands-up, busted pose and fade-out are spread over 30 ticks.
-        i += 1
-        If i = 1 Then
+        arrestTicks += 1
+        If arrestTicks = 1 Then
             GTA.Game.LocalPlayer.Character.SayAmbientSpeech("ARREST_PLAYER")
             GTA.Game.LocalPlayer.Character.Task.ShootAt(criminals(0), GTA.ShootMode.Stupid, 15000)
             criminals(0).DropCurrentWeapon()
@@ -249,12 +249,12 @@ Public Class DrugDeal
             criminals(0).Task.HandsUp(2000)
             criminals(0).SayAmbientSpeech("ARRESTED")
         End If
-        If i = 15 Then
+        If arrestTicks = 15 Then
             criminals(0).Task.ClearAll()
             criminals(0).Task.PlayAnimation(New GTA.AnimationSet("busted"), "idle_2_hands_up", 7.0F, GTA.AnimationFlags.Loop)
             GTA.Game.LocalPlayer.Character.SayAmbientSpeech("ARREST_PED")
         End If
-        If i = 30 Then
+        If arrestTicks = 30 Then
 
             GTA.Game.FadeScreenOut(3000, True)
             ' The suspect is deleted before Finish, and Finish checks Exists, so the deleted ped
@@ -269,7 +269,7 @@ Public Class DrugDeal
             ObjectVars.lcpdFunc.musicr()
             ObjectVars.lcpdFunc.AddOneToArrestCount()
             GTA.Game.LocalPlayer.Money += 400
-            i = 0
+            arrestTicks = 0
             Callouts.DisplayText(Callouts.eDisplayTextType.Radio, "Be advised, suspect in custody.", 5000)
         End If
 
@@ -281,7 +281,7 @@ Public Class DrugDeal
             ' run.
             If missionState = eMissionState.Off Then
                 ClearAllLists()
-                i = 0
+                arrestTicks = 0
                 missionState = eMissionState.Started
             End If
             Select Case missionState

@@ -18,10 +18,10 @@ Public Class Mugging
     Private Shared missionState As eMissionState = eMissionState.Off
 
     ''' <summary>
-    ''' Tick counter for Arresting, used the same way as i in DrugDeal: events at 1, 15 and 30, then
+    ''' Tick counter for Arresting, used the same way as in DrugDeal: events at 1, 15 and 30, then
     ''' reset to 0.
     ''' </summary>
-    Private Shared j As Integer
+    Private Shared arrestTicks As Integer
 
     Private Shared criminals As New List(Of GTA.Ped)
     Private Shared civilians As New List(Of GTA.Ped)
@@ -224,8 +224,8 @@ Public Class Mugging
         If IsCriminalDead(criminals(0)) Then Return
         If IsCivilianDead(civilians(0)) Then Return
 
-        j += 1
-        If j = 1 Then
+        arrestTicks += 1
+        If arrestTicks = 1 Then
             GTA.Game.LocalPlayer.Character.SayAmbientSpeech("ARREST_PLAYER")
             GTA.Game.LocalPlayer.Character.Task.ShootAt(criminals(0), GTA.ShootMode.Stupid, 15000)
             criminals(0).DropCurrentWeapon()
@@ -235,12 +235,12 @@ Public Class Mugging
             criminals(0).Task.HandsUp(2000)
             criminals(0).SayAmbientSpeech("ARRESTED")
         End If
-        If j = 15 Then
+        If arrestTicks = 15 Then
             criminals(0).Task.ClearAll()
             criminals(0).Task.PlayAnimation(New GTA.AnimationSet("busted"), "idle_2_hands_up", 7.0F, GTA.AnimationFlags.Loop)
             GTA.Game.LocalPlayer.Character.SayAmbientSpeech("ARREST_PED")
         End If
-        If j = 30 Then
+        If arrestTicks = 30 Then
 
             GTA.Game.FadeScreenOut(3000, True)
 
@@ -253,7 +253,7 @@ Public Class Mugging
             ObjectVars.lcpdFunc.musicr()
             ObjectVars.lcpdFunc.AddOneToArrestCount()
             GTA.Game.LocalPlayer.Money += 400
-            j = 0
+            arrestTicks = 0
             Callouts.DisplayText(Callouts.eDisplayTextType.Radio, "Be advised, suspect in custody.", 5000)
         End If
     End Sub
@@ -277,7 +277,7 @@ Public Class Mugging
         Try
             If missionState = eMissionState.Off Then
                 ClearAllLists()
-                j = 0
+                arrestTicks = 0
                 missionState = eMissionState.Started
             End If
             Select Case missionState

@@ -21,9 +21,8 @@ Namespace FirstResponse
 
 		Private Shared Sub Started()
 			Dim vehModel As Model = "merit"
-			Dim vehicle_position As Vector3 = Game.LocalPlayer.Character.Position
 
-			Dim suspectVehicle As Vehicle = World.CreateVehicle(vehModel, vehicle_position.Around(90))
+			Dim suspectVehicle As Vehicle = World.CreateVehicle(vehModel, Game.LocalPlayer.Character.Position.Around(90))
 
 			' If the getaway car failed to spawn, no suspects are created. Finish then releases
 			' whatever the lists hold and resets both mission states.
@@ -33,12 +32,10 @@ Namespace FirstResponse
 
 
 				Dim pedModel As Model = "M_Y_STREET_04"
-				Dim position1 As Vector3 = Game.LocalPlayer.Character.Position
-				Dim suspect1 As Ped = World.CreatePed(pedModel, position1.Around(10), RelationshipGroup.Special)
+				Dim suspect1 As Ped = World.CreatePed(pedModel, Game.LocalPlayer.Character.Position.Around(10), RelationshipGroup.Special)
 
 				Dim pedModel2 As Model = "M_Y_STREET_04"
-				Dim position2 As Vector3 = Game.LocalPlayer.Character.Position
-				Dim suspect2 As Ped = World.CreatePed(pedModel2, position2.Around(10), RelationshipGroup.Special)
+				Dim suspect2 As Ped = World.CreatePed(pedModel2, Game.LocalPlayer.Character.Position.Around(10), RelationshipGroup.Special)
 
 				criminals.Add(suspect1)
 				criminals.Add(suspect2)

@@ -146,10 +146,10 @@ Namespace FirstResponse
 					Next
 
 					Game.LocalPlayer.Character.SayAmbientSpeech("WANTED_LEVEL_INC_TO_2")
-					crim_blips(1).Display = CType(BlipDisplay.ArrowAndMap, BlipDisplay)
-					crim_blips(2).Display = CType(BlipDisplay.ArrowAndMap, BlipDisplay)
-					crim_blips(3).Display = CType(BlipDisplay.ArrowAndMap, BlipDisplay)
-					crim_blips(4).Display = CType(BlipDisplay.ArrowAndMap, BlipDisplay)
+					crim_blips(1).Display = BlipDisplay.ArrowAndMap
+					crim_blips(2).Display = BlipDisplay.ArrowAndMap
+					crim_blips(3).Display = BlipDisplay.ArrowAndMap
+					crim_blips(4).Display = BlipDisplay.ArrowAndMap
 
 					Native.Function.Call("TRIGGER_VIGILANTE_CRIME", 2, Game.LocalPlayer.Character.Position.X, Game.LocalPlayer.Character.Position.Y, Game.LocalPlayer.Character.Position.Z)
 
@@ -179,8 +179,6 @@ Namespace FirstResponse
 		''' NothingHere.
 		''' </summary>
 		Private Shared Sub CopInspect()
-			Dim _willTakeBackup As Boolean = False
-
 			crim_blips(0).Delete()
 
 			Callouts.DisplayText(Callouts.eDisplayTextType.Info, "Investigate the area", 5000)
@@ -313,15 +311,15 @@ Namespace FirstResponse
 		''' no longer exist are not counted.
 		''' </summary>
 		Private Shared Function AreCriminalsDead(ByVal peds As List(Of Ped))
-			Dim alldead As Integer = 0
+			Dim deadCount As Integer = 0
 			For Each crim As Ped In peds
 				If Callouts.Exists(crim) Then
 					If crim.isAliveAndWell = False Then
-						alldead = alldead + 1
+						deadCount = deadCount + 1
 					End If
 				End If
 			Next
-			If alldead = 4 Then
+			If deadCount = 4 Then
 				Return True
 			Else : Return False
 			End If

@@ -35,11 +35,11 @@ Namespace FirstResponse
 
         Private Shared Sub Started()
             Dim CivSpawn As Vector3
-            Dim dist As Double
+            Dim heading As Double
 
             ' Unloaded coords or a nonzero lookup result are treated as failure. The suspect is
             ' then placed on pavement near a random point about 100 m from the player.
-            If (((spawnCoordsLoadSuccess = True) AndAlso (lcpdFunc.getSpawnCoordWithinDistance(Game.LocalPlayer.Character.Position, 50, 200, CivSpawn, dist) = 0)) = False) Then
+            If (((spawnCoordsLoadSuccess = True) AndAlso (lcpdFunc.getSpawnCoordWithinDistance(Game.LocalPlayer.Character.Position, 50, 200, CivSpawn, heading) = 0)) = False) Then
                 lcpdFunc.AppendLog("[SUICIDAL] Unable to load coords!", "CALLOUTS")
                 CivSpawn = World.GetNextPositionOnPavement(Game.LocalPlayer.Character.Position.Around(100))
             End If
@@ -78,11 +78,11 @@ Namespace FirstResponse
                 ' Ammo is set to exactly 100 so later steps can read a lower count as proof that
                 ' he has fired.
                 civilians(0).Weapons.Glock.Ammo = 100
-                Dim _vec As Vehicle = Nothing
+                Dim _backupCar As Vehicle = Nothing
 
                 Dim backupOneCop As Ped = Nothing
                 Dim backupTwoCop As Ped = Nothing
-                lcpdFunc.CreateRandomBackupCopsReturnDriver(1, civilians(0).Position, _vec, backupOneCop, backupTwoCop)
+                lcpdFunc.CreateRandomBackupCopsReturnDriver(1, civilians(0).Position, _backupCar, backupOneCop, backupTwoCop)
 
                 lcpdFunc.setupcop(backupOneCop) : lcpdFunc.setupcop(backupTwoCop)
                 backupOneCop.BecomeMissionCharacter() : backupTwoCop.BecomeMissionCharacter()
@@ -175,22 +175,22 @@ Namespace FirstResponse
             If (Game.LocalPlayer.isTargetting(civilians(0)) = False) Then
                 TargettingPlayerNoLongerTargetting()
             ElseIf ((suicideCounter > 0) AndAlso (suicideCounter < 100)) Then
-                Dim few As Boolean
+                Dim warningShown As Boolean
                 ' Being beyond 12 m on the ground plane counts the same as lowering the aim and
                 ' starts the shootout path.
                 If (Game.LocalPlayer.Character.Position.DistanceTo2D(civilians(0).Position) > 12) Then
                     DisplayText(eDisplayTextType.Info, "You're too far away", 2000)
-                    few = True
+                    warningShown = True
 
                     TargettingPlayerNoLongerTargetting()
 
                     Return
                 End If
-                ' Standing closer than 4 m costs 2 per tick and sets few, which hides the idle
+                ' Standing closer than 4 m costs 2 per tick and sets warningShown, which hides the idle
                 ' prompt.
                 If (Game.LocalPlayer.Character.Position.DistanceTo(civilians(0).Position) < 4) Then
                     DisplayText(eDisplayTextType.Info, "You're spooking the suspect, back off", 2000)
-                    few = True
+                    warningShown = True
                     suicideCounter -= 2
                 End If
 
@@ -231,7 +231,7 @@ Namespace FirstResponse
                         End If
                     Else
                         If ((yWasPressed = False) AndAlso (nWasPressed = False)) Then
-                            If (few = False) Then
+                            If (warningShown = False) Then
                                 DisplayText(eDisplayTextType.Info, "Tap Y to reason with the suspect or N to threaten him.", 300)
                             End If
                             ' Standing idle without pressing either key costs 1 per tick.
@@ -314,13 +314,13 @@ Namespace FirstResponse
             End If
             TextDraw.RemoveText(drawItem0)
             TextDraw.RemoveText(drawItem1)
-            Dim strTypeException As String = ""
+            Dim failureMessage As String = ""
 
             ' Waits until the player is hit or the suspect is down. If neither the player nor a
             ' cop damaged him, his own Die task is what killed him.
             While True
                 If Game.LocalPlayer.Character.HasBeenDamagedBy(civilians(0)) = True Then
-                    strTypeException = "~r~Mission Failed~n~~w~The suspect killed you"
+                    failureMessage = "~r~Mission Failed~n~~w~The suspect killed you"
                     civilians(0).Task.ClearAll()
                     civilians(0).Weapons.Glock.AmmoInClip = 30
                     civilians(0).Task.ShootAt(Game.LocalPlayer.Character, ShootMode.AimAtRandomBodyPartUntilTargetResistsThenAimAtHead, 15000)
@@ -358,8 +358,8 @@ Namespace FirstResponse
                 Game.WaitInCurrentScript(25)
             End While
             Finish()
-            If (strTypeException <> "") Then
-                DisplayText(eDisplayTextType.Info, strTypeException, 5000)
+            If (failureMessage <> "") Then
+                DisplayText(eDisplayTextType.Info, failureMessage, 5000)
             End If
         End Sub
 

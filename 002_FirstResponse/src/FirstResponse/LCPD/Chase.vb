@@ -250,16 +250,16 @@ Public Class Chase
                 If Exists(driver) Then
                     If Exists(driver.CurrentVehicle) = False Then
 
-                        Dim _ar As Ped() = World.GetPeds(driver.Position, 4.0F)
-                        For Each _role As Ped In _ar
-                            If Exists(_role) Then
-                                If _role <> Player.Character Then
-                                    If lcpdFunc.IsCop(_role.Model) Then
+                        Dim _nearbyPeds As Ped() = World.GetPeds(driver.Position, 4.0F)
+                        For Each _nearbyPed As Ped In _nearbyPeds
+                            If Exists(_nearbyPed) Then
+                                If _nearbyPed <> Player.Character Then
+                                    If lcpdFunc.IsCop(_nearbyPed.Model) Then
                                         driver.Weapons.RemoveAll()
                                         driver.Task.ClearAll()
                                         driver.BlockPermanentEvents = True
                                         lcpdFunc.DisplayMessage("radio", "Code 4 - We have the suspect in custody.", 2000, False)
-                                        Native.Function.Call("TASK_CHAR_ARREST_CHAR", _role, driver)
+                                        Native.Function.Call("TASK_CHAR_ARREST_CHAR", _nearbyPed, driver)
                                         lcpdFunc.AddOneToArrestCount()
                                         Finish(True)
                                         Exit Sub
@@ -340,8 +340,8 @@ Public Class Chase
                     End If
                 End If
 
-            Catch Except As Exception
-                lcpdFunc.AppendLog("ERROR: " + Except.ToString, "PURSUIT")
+            Catch ex As Exception
+                lcpdFunc.AppendLog("ERROR: " + ex.ToString, "PURSUIT")
             End Try
         End If
     End Sub
@@ -432,21 +432,21 @@ Public Class Chase
         ' Sweeps cops within 100 of the driver, skipping the player, both heli pilots and any ped
         ' in a group. Off-screen cops are deleted. On-screen cops are released and, if the driver
         ' is alive and well, ordered to arrest them.
-        For Each role As Ped In World.GetPeds(driver.Position, 100.0F)
-            If Exists(role) Then
-                If role <> Player.Character Then
-                    If role <> _helipilot Then
-                        If role <> _helipilot2 Then
-                            If role.isInGroup = False Then
-                                If lcpdFunc.IsCop(role.Model) Then
-                                    role.NoLongerNeeded()
-                                    If role.isOnScreen = False Then
-                                        role.Delete()
+        For Each nearbyPed As Ped In World.GetPeds(driver.Position, 100.0F)
+            If Exists(nearbyPed) Then
+                If nearbyPed <> Player.Character Then
+                    If nearbyPed <> _helipilot Then
+                        If nearbyPed <> _helipilot2 Then
+                            If nearbyPed.isInGroup = False Then
+                                If lcpdFunc.IsCop(nearbyPed.Model) Then
+                                    nearbyPed.NoLongerNeeded()
+                                    If nearbyPed.isOnScreen = False Then
+                                        nearbyPed.Delete()
                                     Else
                                         If Exists(driver) Then
                                             If driver.isAliveAndWell Then
-                                                role.SayAmbientSpeech("SURROUNDED")
-                                                Native.Function.Call("TASK_CHAR_ARREST_CHAR", role, driver)
+                                                nearbyPed.SayAmbientSpeech("SURROUNDED")
+                                                Native.Function.Call("TASK_CHAR_ARREST_CHAR", nearbyPed, driver)
                                             End If
                                         End If
                                     End If
@@ -465,7 +465,7 @@ Public Class Chase
         ' With number 0 or less the loop never runs, yet the backup count, speech and message
         ' below still happen. Each car is created at the player's position and sent after the
         ' suspect vehicle.
-        For i As Double = 0 To Val(number) - 1
+        For i As Double = 0 To number - 1
 
             Try
 
