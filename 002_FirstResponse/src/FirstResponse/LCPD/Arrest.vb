@@ -90,8 +90,8 @@ Public Class Arrest
                                         If ap.isSwimming = False Then
                                             If lcpdFunc.IsCop(ap.Model) = False Then
                                                 ' A suspect who is fighting, shooting, or in or
-                                                ' entering a vehicle is sent to the gunpoint arrest
-                                                ' instead.
+                                                ' entering a vehicle is left alone, with a message to
+                                                ' use the gunpoint arrest instead.
                                                 If ap.isInCombat = False AndAlso ap.isInMeleeCombat = False AndAlso ap.isShooting = False AndAlso ap.isInVehicle() = False AndAlso ap.isGettingIntoAVehicle = False Then
                                                     myc = 0
                                                     ast = AllStates.nar1
@@ -193,8 +193,7 @@ Public Class Arrest
                             Else
                                 citePronoun = "him"
                             End If
-                            Dim p = New Model("AMB_CLIPBOARD")
-                            board = World.CreateObject(p, pc.Position.Around(300))
+                            board = World.CreateObject(New Model("AMB_CLIPBOARD"), pc.Position.Around(300))
                             board.AttachToPed(pc, CType(1232, Bone), New Vector3(0, 0, 0), New Vector3(0, 0, 0))
                             Native.Function.Call("REQUEST_ANIMS", "amb@super_create")
                             pc.Task.PlayAnimation(New AnimationSet("amb@super_create"), "stand_create", 7.0F, CType(16, AnimationFlags))

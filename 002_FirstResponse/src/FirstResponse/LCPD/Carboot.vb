@@ -35,7 +35,7 @@ Public Class Carboot
         ObjectVars.lcpdboot = Me
         Interval = 500
     End Sub
-    Public Sub Disarm()
+    Public Sub RestockFromTrunk()
         Try
             Dim copcar As Vehicle = World.GetClosestVehicle(pc.Position, 5)
             If Exists(copcar) AndAlso Not Exists(Player.Character.CurrentVehicle) Then

@@ -38,7 +38,7 @@ Public Class Disarm
         ObjectVars.lcpddisarm = Me
     End Sub
 
-    Public Sub funtionNameD()
+    Public Sub DisarmNearestPed()
         Try
             Dim p As Ped = lcpdFunc.getclosestped(3.0F)
             ' Only armed peds who are not firing are taken. If no ped is within 3 units, nothing
@@ -50,8 +50,8 @@ Public Class Disarm
                     p.Task.ClearAll()
                     pc.Task.ClearAll()
 
-                    Native.Function.Call("TASK_TURN_CHAR_TO_FACE_CHAR", New Parameter() {CType(p, Parameter), CType(pc, Parameter)})
-                    Native.Function.Call("TASK_TURN_CHAR_TO_FACE_CHAR", New Parameter() {CType(pc, Parameter), CType(p, Parameter)})
+                    Native.Function.Call("TASK_TURN_CHAR_TO_FACE_CHAR", New Parameter() {p, pc})
+                    Native.Function.Call("TASK_TURN_CHAR_TO_FACE_CHAR", New Parameter() {pc, p})
                     ' Gives both peds 700 ms to finish turning before the paired animations start.
                     Wait(700)
 
@@ -61,7 +61,7 @@ Public Class Disarm
                     Player.CanControlCharacter = False
                     Player.Character.PreventRagdoll = True
                     p.PreventRagdoll = True
-                    Native.Function.Call("REQUEST_ANIMS", New Parameter() {CType("melee_counters", Parameter)})
+                    Native.Function.Call("REQUEST_ANIMS", New Parameter() {"melee_counters"})
                     Player.Character.Task.PlayAnimation(New AnimationSet("melee_counters"), "disarm_knife_r", 6.0F, AnimationFlags.Unknown01)
                     p.Task.PlayAnimation(New AnimationSet("melee_counters"), "disarmed_knife_r", 6.0F, AnimationFlags.Unknown01)
                     Wait(1000) 'Always time your drop weapon call with animation!

@@ -148,14 +148,14 @@ Public Class Frisk
             FriskP1.Task.AlwaysKeepTask = True
             FriskP1.Task.ClearAll()
 
-            Dim hm As String
-            Dim hp As String
+            Dim objPronoun As String
+            Dim possPronoun As String
             If FriskP1.Gender = Gender.Female Then
-                hm = "her"
-                hp = "her"
+                objPronoun = "her"
+                possPronoun = "her"
             Else
-                hm = "him"
-                hp = "his"
+                objPronoun = "him"
+                possPronoun = "his"
             End If
 
             ' The prompt repeats every tick until Sprint is pressed.
@@ -171,13 +171,13 @@ Public Class Frisk
                 FriskP1.Task.ClearAll()
                 FriskState = AllStates.Frisk4
             Else
-                lcpdFunc.DisplayMessage("info", "Press SPRINT to order " + hm + " to put " + hp + " hands up.", 1000, False)
+                lcpdFunc.DisplayMessage("info", "Press SPRINT to order " + objPronoun + " to put " + possPronoun + " hands up.", 1000, False)
             End If
         End If
 
         ' The Exists check covers a ped that has despawned since the stop.
         If FriskState = AllStates.Frisk4 AndAlso Exists(FriskP1) Then
-            Native.Function.Call("REQUEST_ANIMS", New Parameter() {CType("cop", Parameter)})
+            Native.Function.Call("REQUEST_ANIMS", New Parameter() {"cop"})
             Native.Function.Call("TASK_PLAY_ANIM_WITH_ADVANCED_FLAGS", New Parameter() {FriskP1, "armsup_2_searched_pose", "cop", 1.0F, False, 0, 0, 0, -1})
             ' Until the pose is seen playing, it is started again and the state stays Frisk4, so
             ' the next tick retries.
@@ -276,8 +276,7 @@ Public Class Frisk
         ' short-circuit. For a missing ped it returns Nothing, which reads as False in the tests
         ' above.
         If Exists(ped) Then
-            Dim [option] As Integer = 1
-            If Native.Function.Call(Of Boolean)("HAS_CHAR_GOT_WEAPON", New Parameter() {ped, [option]}) Or Native.Function.Call(Of Boolean)("IS_CHAR_ARMED", New Parameter() {ped}) Then
+            If Native.Function.Call(Of Boolean)("HAS_CHAR_GOT_WEAPON", New Parameter() {ped, 1}) Or Native.Function.Call(Of Boolean)("IS_CHAR_ARMED", New Parameter() {ped}) Then
                 Return True
             Else
                 Return False

@@ -14,17 +14,17 @@ Public Class PullOver
     Inherits Script
 
     Private ppos As Vector3
-    Private vecsideval As Vector3
-    Private pvec1 As Vector3
+    Private sideOffset As Vector3
+    Private lookAheadOffset As Vector3
     Private pullpos As Vector3
     Private pvec2 As Vector3
-    Private pvec3val As Vector3
-    Private pvec3 As Vector3
-    Private namea As String
-    Private valid As String
-    Private dob1 As Integer
-    Private dob2 As Integer
-    Private dob3 As Integer
+    Private parkOffset As Vector3
+    Private parkPosition As Vector3
+    Private driverName As String
+    Private licenceStatus As String
+    Private birthDay As Integer
+    Private birthMonth As Integer
+    Private birthYear As Integer
     Private pc As Ped
     Private Instruction1 As Texture
     Private Instruction2 As Texture
@@ -48,9 +48,9 @@ Public Class PullOver
         Instruction4 = Resources.GetTexture("option4.png")
         ' The car ahead is looked for 10 units in front, it pulls over to its right, and the
         ' player parks 7 units behind it.
-        pvec1 = New Vector3(0, 10, 0)
-        vecsideval = New Vector3(4, 0, 0)
-        pvec3val = New Vector3(0, -7, 0)
+        lookAheadOffset = New Vector3(0, 10, 0)
+        sideOffset = New Vector3(4, 0, 0)
+        parkOffset = New Vector3(0, -7, 0)
     End Sub
 
     Public Sub Pull()
@@ -60,7 +60,7 @@ Public Class PullOver
             If Not GlobalVars.onchase = True Then
 
                 ' Calling Pull again during stages 1 to 3 cancels the stop. From Stage4 on, Pull
-                ' neither cancels nor starts a new stop.
+                ' does not cancel it.
                 If GlobalVars.PullState = GlobalVars.AllStates.POStage1 Or GlobalVars.PullState = GlobalVars.AllStates.POStage2 Or GlobalVars.PullState = GlobalVars.AllStates.POStage3 Then
                     ObjectVars.lcpdFunc.DisplayMessage("info", "Traffic stop cancelled.", 2000, False)
                     Me.Cancel()
@@ -77,12 +77,12 @@ Public Class PullOver
                                         If ObjectVars.lcpdFunc.isCopCar(.Model) = True Then
                                             ' Only vehicles within 5 units of the offset point
                                             ' next to the player's car are considered.
-                                            GlobalVars.pulled = World.GetClosestVehicle(.GetOffsetPosition(pvec1), 5)
+                                            GlobalVars.pulled = World.GetClosestVehicle(.GetOffsetPosition(lookAheadOffset), 5)
 
                                             If Exists(GlobalVars.pulled) Then
 
 
-                                                GlobalVars.vecside = World.GetNextPositionOnStreet(GlobalVars.pulled.GetOffsetPosition(vecsideval))
+                                                GlobalVars.vecside = World.GetNextPositionOnStreet(GlobalVars.pulled.GetOffsetPosition(sideOffset))
                                                 GlobalVars.pulldriver = GlobalVars.pulled.GetPedOnSeat(VehicleSeat.Driver)
                                                 'Check for existence...
                                                 If Exists(GlobalVars.pulldriver) Then
@@ -158,23 +158,23 @@ Public Class PullOver
             ' Stage3 sets Stage4, Stage4 sets Stage5, and Stage5 places the checkpoint, all in one
             ' tick.
             If GlobalVars.PullState = GlobalVars.AllStates.POStage1 Then
-                pvec3 = GlobalVars.pulled.GetOffsetPosition(pvec3val)
+                parkPosition = GlobalVars.pulled.GetOffsetPosition(parkOffset)
                 GlobalVars.pullcounter = GlobalVars.pullcounter + 1
 
                 ' The vehicle is captured here so its hazard lights can be switched off after the
                 ' stop, even if the player has left it by then.
                 GlobalVars.playerveh = Player.LastVehicle
-                ' The counter passes 10 on the eleventh Stage1 tick. Until then, pvec3 is
+                ' The counter passes 10 on the eleventh Stage1 tick. Until then, parkPosition is
                 ' recomputed every tick, so it follows the car while it is still pulling in.
                 If GlobalVars.pullcounter > 10 Then
                     GlobalVars.pullcounter = 0
 
-                    pvec3 = GlobalVars.pulled.GetOffsetPosition(pvec3val)
+                    parkPosition = GlobalVars.pulled.GetOffsetPosition(parkOffset)
                     Player.CanControlCharacter = True
 
                     Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", "Park up behind the vehicle.", 5000, 1)
                     GlobalVars.PullState = GlobalVars.AllStates.POStage2
-                    ' Freezing the car fixes the stopping point, so pvec3 stays valid for the
+                    ' Freezing the car fixes the stopping point, so parkPosition stays valid for the
                     ' Stage2 distance check.
                     GlobalVars.pulled.EngineRunning = False
                     GlobalVars.pulled.FreezePosition = True
@@ -186,7 +186,7 @@ Public Class PullOver
                 If Player.Character.isInVehicle Then
                     ' The distance check is 2D, so a height difference between the player and the
                     ' point does not block it.
-                    If Player.Character.Position.DistanceTo2D(pvec3) < 2.5 Then
+                    If Player.Character.Position.DistanceTo2D(parkPosition) < 2.5 Then
                         check1.Disable()
                         GlobalVars.PullState = GlobalVars.AllStates.POStage3
                     Else
@@ -493,7 +493,7 @@ Public Class PullOver
                 pc.SayAmbientSpeech("Thanks")
                 ' Names must run before the message so the licence fields are freshly generated.
                 Names()
-                Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", "Name: " & namea & " DOB: " & dob1 & "/" & dob2 & "/" & dob3 & " Status: " & valid, 6000, 1)
+                Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", "Name: " & driverName & " DOB: " & birthDay & "/" & birthMonth & "/" & birthYear & " Status: " & licenceStatus, 6000, 1)
                 Wait(3000)
                 pc.Task.ClearAll()
                 GlobalVars.pulldriver.Task.ClearAll()
@@ -621,7 +621,7 @@ Public Class PullOver
 
 
     ''' <summary>
-    ''' Fills namea, the date of birth and valid with random values for the licence check.
+    ''' Fills driverName, the date of birth and licenceStatus with random values for the licence check.
     ''' </summary>
     Public Sub Names()
 
@@ -630,39 +630,39 @@ Public Class PullOver
         ' makes 10. That value falls to the Else branch.
         Dim nameIndex As Object = Int(Rnd() * 10 + 1)
         ' The day only goes up to 28, so every month has a real date.
-        dob1 = Int(Rnd() * 28 + 1)
-        dob2 = Int(Rnd() * 12 + 1)
+        birthDay = Int(Rnd() * 28 + 1)
+        birthMonth = Int(Rnd() * 12 + 1)
         Dim minDate As Integer = 1950
         ' The year is 1950 plus 1 to 35, which gives 1951 to 1985.
-        dob3 = minDate + Int(Rnd() * 35 + 1)
+        birthYear = minDate + Int(Rnd() * 35 + 1)
         Dim v As Integer = Int(Rnd() * 5 + 1)
 
         If nameIndex = 1 Then
-            namea = "Dick Trickle"
+            driverName = "Dick Trickle"
         ElseIf nameIndex = 2 Then
-            namea = "Phil Graves"
+            driverName = "Phil Graves"
         ElseIf nameIndex = 3 Then
-            namea = "Rick Shaw"
+            driverName = "Rick Shaw"
         ElseIf nameIndex = 4 Then
-            namea = "Robin Banks"
+            driverName = "Robin Banks"
         ElseIf nameIndex = 5 Then
-            namea = "Tim Burr"
+            driverName = "Tim Burr"
         ElseIf nameIndex = 6 Then
-            namea = "Phil Macrackin"
+            driverName = "Phil Macrackin"
         ElseIf nameIndex = 7 Then
-            namea = "Walter Mellon"
+            driverName = "Walter Mellon"
         ElseIf nameIndex = 8 Then
-            namea = "Oliver Sudden"
+            driverName = "Oliver Sudden"
         ElseIf nameIndex = 9 Then
-            namea = "Phillupa Bucket"
+            driverName = "Phillupa Bucket"
         Else
-            namea = "Robbie Ree"
+            driverName = "Robbie Ree"
         End If
         ' v runs from 1 to 5, so 1 and 2 give "Not valid", which is 2 out of 5 outcomes.
         If v < 3 Then
-            valid = "Not valid"
+            licenceStatus = "Not valid"
         Else
-            valid = "Valid"
+            licenceStatus = "Valid"
         End If
     End Sub
 

@@ -23,10 +23,10 @@ Namespace FirstResponse.LCPD
         Dim blip2 As Blip
         Dim gun1 As GTA.Object
         Dim gun2 As GTA.Object
-        Dim boolc As Boolean = False
-        Dim boolr As Boolean = False
+        Dim holdingCoffee As Boolean = False
+        Dim holdingRadio As Boolean = False
         Dim coffeemug As GTA.Object
-        Dim radioob As GTA.Object
+        Dim radioProp As GTA.Object
         Dim booly As Boolean = False
 
        
@@ -90,19 +90,19 @@ Namespace FirstResponse.LCPD
         Sub spawnpedtoheadshotplayer()
             ' The ped is spawned 6 units in front of the player. The 50 ms wait gives it time to
             ' be created before the Exists check.
-            Dim PS0 As Ped = World.CreatePed(Player.Character.GetOffsetPosition(New Vector3(0, 6, 0)))
+            Dim shooter As Ped = World.CreatePed(Player.Character.GetOffsetPosition(New Vector3(0, 6, 0)))
             Wait(50)
-            If Exists(PS0) Then
-                Dim PScoord As New Vector3
+            If Exists(shooter) Then
+                Dim headPosition As New Vector3
                 ' Head position is read once, before the ped turns and fires.
-                PScoord = Player.Character.GetBonePosition(Bone.Head)
-                PS0.Weapons.Glock.Ammo = 100
-                Native.Function.Call("SET_CURRENT_CHAR_WEAPON", PS0, 7)
+                headPosition = Player.Character.GetBonePosition(Bone.Head)
+                shooter.Weapons.Glock.Ammo = 100
+                Native.Function.Call("SET_CURRENT_CHAR_WEAPON", shooter, 7)
                 ' Facing opposite to the player's heading turns the ped toward the player.
-                PS0.Heading = Player.Character.Heading - 180
-                Native.Function.Call("FIRE_PED_WEAPON", PS0, PScoord.X, PScoord.Y, PScoord.Z)
+                shooter.Heading = Player.Character.Heading - 180
+                Native.Function.Call("FIRE_PED_WEAPON", shooter, headPosition.X, headPosition.Y, headPosition.Z)
                 ' Deleted right after the single shot.
-                PS0.Delete()
+                shooter.Delete()
             End If
         End Sub
 
@@ -131,7 +131,7 @@ Namespace FirstResponse.LCPD
         End Sub
 
         Sub Coffee()
-            If boolc = False Then
+            If holdingCoffee = False Then
                 ' The cup is created 10 units above the player, then attached to the right hand at
                 ' zero offset.
                 coffeemug = World.CreateObject("amb_coffee", Player.Character.GetOffsetPosition(New Vector3(0, 0, 10)))
@@ -139,9 +139,9 @@ Namespace FirstResponse.LCPD
                     coffeemug.AttachToPed(pc, Bone.RightHand, New Vector3(0, 0, 0), New Vector3(0, 0, 0))
                     Native.Function.Call("REQUEST_ANIMS", "amb@coffee_hold")
                     Native.Function.Call("TASK_PLAY_ANIM_SECONDARY_UPPER_BODY", pc, "hold_coffee", "amb@coffee_hold", 4.0, True, 0, 0, 0, -1)
-                    ' boolc changes only when the object exists. If creation fails, the next call
+                    ' holdingCoffee changes only when the object exists. If creation fails, the next call
                     ' tries again.
-                    boolc = True
+                    holdingCoffee = True
                 End If
             Else
                 ' If the cup no longer exists, the next call takes a new one.
@@ -149,13 +149,13 @@ Namespace FirstResponse.LCPD
                     coffeemug.Detach()
                     coffeemug.NoLongerNeeded()
                 End If
-                boolc = False
+                holdingCoffee = False
             End If
         End Sub
 
         Sub Coffeedrink()
             ' Drinking requires the cup state set by Coffee.
-            If boolc = True Then
+            If holdingCoffee = True Then
                 If Exists(coffeemug) Then
                     Native.Function.Call("REQUEST_ANIMS", "amb@coffee_idle_m")
                     ' Plays once on the upper body, so the player can keep moving.
@@ -167,27 +167,27 @@ Namespace FirstResponse.LCPD
         End Sub
 
         Sub Radio()
-            If boolr = False Then
-                radioob = World.CreateObject("amb_walkietalkie", Player.Character.GetOffsetPosition(New Vector3(0, 0, 10)))
-                If Exists(radioob) Then
-                    ' Attached at zero offset like the coffee cup, and boolr follows the same
-                    ' rules as boolc.
-                    radioob.AttachToPed(pc, Bone.RightHand, New Vector3(0, 0, 0), New Vector3(0, 0, 0))
-                    boolr = True
+            If holdingRadio = False Then
+                radioProp = World.CreateObject("amb_walkietalkie", Player.Character.GetOffsetPosition(New Vector3(0, 0, 10)))
+                If Exists(radioProp) Then
+                    ' Attached at zero offset like the coffee cup, and holdingRadio follows the same
+                    ' rules as holdingCoffee.
+                    radioProp.AttachToPed(pc, Bone.RightHand, New Vector3(0, 0, 0), New Vector3(0, 0, 0))
+                    holdingRadio = True
                 End If
             Else
-                If Exists(radioob) Then
-                    radioob.Detach()
-                    radioob.NoLongerNeeded()
+                If Exists(radioProp) Then
+                    radioProp.Detach()
+                    radioProp.NoLongerNeeded()
                 End If
-                boolr = False
+                holdingRadio = False
             End If
         End Sub
 
         Sub Radiotalk()
             ' Talking requires the radio state set by Radio.
-            If boolr = True Then
-                If Exists(radioob) Then
+            If holdingRadio = True Then
+                If Exists(radioProp) Then
                     Native.Function.Call("REQUEST_ANIMS", "cop_wander_radio")
                     Native.Function.Call("TASK_PLAY_ANIM_SECONDARY_UPPER_BODY", pc, "walk_answer_radio_a", "cop_wander_radio", 4.0, False, 0, 0, 0, -1)
                 End If

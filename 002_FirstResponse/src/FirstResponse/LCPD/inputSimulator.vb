@@ -70,9 +70,9 @@ Namespace FirstResponse.LCPD
             ' only 4D goes into scanCode.
             If ((scanCode And &HFF00) = &HE000) Then input(0).flags = input(0).flags Or KEY_EXTENDED
             If press Then
-                input(0).scanCode = CInt(scanCode) And &HFF
+                input(0).scanCode = scanCode And &HFF
             Else
-                input(0).scanCode = CInt(scanCode) And &HFF
+                input(0).scanCode = scanCode And &HFF
                 input(0).flags = input(0).flags Or KEY_UP
             End If
 
