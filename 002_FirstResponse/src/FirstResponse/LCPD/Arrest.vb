@@ -196,7 +196,7 @@ Public Class Arrest
                             board = World.CreateObject(New Model("AMB_CLIPBOARD"), pc.Position.Around(300))
                             board.AttachToPed(pc, CType(1232, Bone), New Vector3(0, 0, 0), New Vector3(0, 0, 0))
                             Native.Function.Call("REQUEST_ANIMS", "amb@super_create")
-                            pc.Task.PlayAnimation(New AnimationSet("amb@super_create"), "stand_create", 7.0F, CType(16, AnimationFlags))
+                            pc.Task.PlayAnimation(New AnimationSet("amb@super_create"), "stand_create", 7.0F, AnimationFlags.Unknown05)
                             ast = AllStates.nti2a
                         End If
                     End If
@@ -208,7 +208,7 @@ Public Class Arrest
                     If ast = AllStates.nti2 Then
                         Game.Console.Print("nti2")
                         If counter2 = 3 Then
-                            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_a"), "stand_idle_a", 7.0F, CType(1, AnimationFlags))
+                            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_a"), "stand_idle_a", 7.0F, AnimationFlags.Unknown01)
                         End If
                         If counter2 > 15 Then
                             counter2 = 0
@@ -247,7 +247,7 @@ Public Class Arrest
                             board.NoLongerNeeded()
                         End If
                         pc.SayAmbientSpeech("TOll_PAID_YES")
-                        pc.Task.PlayAnimation(New AnimationSet("amb@super_part"), "hold", 7.0F, CType(1, AnimationFlags))
+                        pc.Task.PlayAnimation(New AnimationSet("amb@super_part"), "hold", 7.0F, AnimationFlags.Unknown01)
                         ' On payment, the suspect is released to wander, with a civilian group and
                         ' Respect toward cops and the player, and the citation count goes up.
                         ArrestP1.Task.ClearAll()
@@ -402,7 +402,7 @@ Public Class Arrest
                             checkp.Visible = False
                             Player.Character.Heading = ArrestP1.Heading
                             lcpdFunc.CuffPed(ArrestP1)
-                            Player.Character.Task.PlayAnimation(cop, "cop_search", 4.0F, CType(1, AnimationFlags))
+                            Player.Character.Task.PlayAnimation(cop, "cop_search", 4.0F, AnimationFlags.Unknown01)
                             ArrestP1.Weapons.RemoveAll()
                             ast = AllStates.narfrisk2
                         Else
@@ -527,9 +527,9 @@ Public Class Arrest
                         ' turned 90 degrees from the suspect's heading.
                         Player.Character.Position = ArrestP1.GetOffsetPosition(New Vector3(-0.8, -0.1, 0))
                         Player.Character.Heading = ArrestP1.Heading - 90.0F
-                        Player.Character.Animation.Play(New AnimationSet("medic"), "medic_cpr_out", 4.0F, CType(1, AnimationFlags))
+                        Player.Character.Animation.Play(New AnimationSet("medic"), "medic_cpr_out", 4.0F, AnimationFlags.Unknown01)
                         If (ArrestP1.Animation.isPlaying(New AnimationSet("medic"), "medic_cpr_out") = False) Then
-                            Player.Character.Animation.Play(New AnimationSet("medic"), "medic_cpr_out", 4.0F, CType(1, AnimationFlags))
+                            Player.Character.Animation.Play(New AnimationSet("medic"), "medic_cpr_out", 4.0F, AnimationFlags.Unknown01)
                         End If
                         ArrestP1.PreventRagdoll = True
                         ArrestP1.FreezePosition = False
@@ -625,15 +625,15 @@ Public Class Arrest
     End Sub
 
     Private Sub ArrestPed()
-        ArrestP1.Task.PlayAnimation(New AnimationSet("missfrancis2"), "nod_yes_a", 7.0F, CType(1, AnimationFlags))
+        ArrestP1.Task.PlayAnimation(New AnimationSet("missfrancis2"), "nod_yes_a", 7.0F, AnimationFlags.Unknown01)
         ' The first calls, counter 0 and 1, play the cuffing sequence. From counter 8, the screen
         ' fades out and the state moves to Finish.
         If (ArrestCounter < 2) Then
             pc.SayAmbientSpeech("PLACE_HANDS_ON_HEAD")
             Game.FadeScreenOut(3000, True)
             ArrestP1.Heading = pc.Heading
-            ArrestP1.Task.PlayAnimation(New AnimationSet("cop"), "crim_cuffed", 7.0F, CType(1, AnimationFlags))
-            pc.Task.PlayAnimation(cop, "cop_cuff", 7.0F, CType(1, AnimationFlags))
+            ArrestP1.Task.PlayAnimation(New AnimationSet("cop"), "crim_cuffed", 7.0F, AnimationFlags.Unknown01)
+            pc.Task.PlayAnimation(cop, "cop_cuff", 7.0F, AnimationFlags.Unknown01)
             Game.FadeScreenIn(3000, False)
         ElseIf (ArrestCounter > 7) Then
             Game.FadeScreenOut(5000, True)
@@ -649,8 +649,8 @@ Public Class Arrest
         ' Branches are tested from the highest threshold down. Counter 0 starts the chat, 4 to 7
         ' shows the clipboard, 8 to 10 plays the wallet animation, and 11 finishes.
         If (ArrestCounter < 1) Then
-            pc.Task.PlayAnimation(night, "street_chat_b", 7.0F, CType(1, AnimationFlags))
-            ArrestP1.Task.PlayAnimation(New AnimationSet("missfrancis2"), "nod_yes_a", 7.0F, CType(1, AnimationFlags))
+            pc.Task.PlayAnimation(night, "street_chat_b", 7.0F, AnimationFlags.Unknown01)
+            ArrestP1.Task.PlayAnimation(New AnimationSet("missfrancis2"), "nod_yes_a", 7.0F, AnimationFlags.Unknown01)
         ElseIf (ArrestCounter > 10) Then
             Game.FadeScreenIn(3000, True)
             ArrestP1.Task.WanderAround()
@@ -671,13 +671,13 @@ Public Class Arrest
             ArrestScenario = 0
             ArrestState = AllStates.Off
         ElseIf (ArrestCounter > 7) Then
-            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_b"), "stand_idle_b", 7.0F, CType(1, AnimationFlags))
-            ArrestP1.Task.PlayAnimation(New AnimationSet("amb@shop_int"), "m_putwalletaway_pocket", 7.0F, CType(1, AnimationFlags))
+            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_b"), "stand_idle_b", 7.0F, AnimationFlags.Unknown01)
+            ArrestP1.Task.PlayAnimation(New AnimationSet("amb@shop_int"), "m_putwalletaway_pocket", 7.0F, AnimationFlags.Unknown01)
         ElseIf (ArrestCounter > 3) Then
             If Not Exists(ArrestClip) Then ArrestClip = World.CreateObject(New Model("amb_clipboard"), pc.Position)
             ArrestClip.AttachToPed(pc, CType(1232, Bone), New Vector3(0, 0, 0), New Vector3(0, 0, 0))
-            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_a"), "stand_idle_a", 7.0F, CType(1, AnimationFlags))
-            ArrestP1.Task.PlayAnimation(New AnimationSet("amb@wallet"), "stand_check_wallet", 7.0F, CType(1, AnimationFlags))
+            pc.Task.PlayAnimation(New AnimationSet("amb@super_idles_a"), "stand_idle_a", 7.0F, AnimationFlags.Unknown01)
+            ArrestP1.Task.PlayAnimation(New AnimationSet("amb@wallet"), "stand_check_wallet", 7.0F, AnimationFlags.Unknown01)
             If Exists(ArrestClip) Then
                 ArrestClip.Detach()
             End If
