@@ -29,7 +29,7 @@ Public Module Action_Duty
     Public use4 As Integer
     Public susr As GTA.RelationshipGroup
     Public savepos As GTA.Vector3
-    Public valid, valid2, skin, car As Boolean
+    Public copModelChosen, copCarChosen, skin, car As Boolean
     Public savedmodel As GTA.Model
     Public arrg As GTA.RelationshipGroup
     Public guncop As Boolean

@@ -25,8 +25,7 @@ Public Class Statistics
     ''' </summary>
     Private Shared Function GenerateStatisticObject() As StatisticsObject
         Dim statObject As New StatisticsObject()
-        Dim os As OperatingSystem = System.Environment.OSVersion
-        statObject.WinVersion = os.VersionString
+        statObject.WinVersion = System.Environment.OSVersion.VersionString
         statObject.LCPDVersion = LCPDVersion
         statObject.CPUCount = Environment.ProcessorCount
         statObject.GTAVersion = GTA.Game.Version
@@ -71,8 +70,7 @@ Public Class Statistics
         ' Rewind so that the reader starts at the JSON the serializer has just written.
         ms.Position = 0
         Dim sr As StreamReader = New StreamReader(ms)
-        Dim jsonToSend As String = sr.ReadToEnd()
-        QueueToSend = jsonToSend
+        QueueToSend = sr.ReadToEnd()
         ' Runs on a pool thread, so a slow web request does not hold up the caller.
         ThreadPool.QueueUserWorkItem(New WaitCallback(AddressOf SendStatistics))
     End Sub

@@ -85,9 +85,9 @@ Namespace CSharp.LCPD
             RequestModel(name)
             RequestModel(pedName)
 
-            Dim ptr1 As GTA.Native.Pointer = CType(GetType(GTA.Ped), GTA.Native.Pointer)
-            Dim ptr2 As GTA.Native.Pointer = CType(GetType(GTA.Ped), GTA.Native.Pointer)
-            Dim ptr3 As GTA.Native.Pointer = CType(GetType(GTA.Vehicle), GTA.Native.Pointer)
+            Dim ptr1 As GTA.Native.Pointer = GetType(GTA.Ped)
+            Dim ptr2 As GTA.Native.Pointer = GetType(GTA.Ped)
+            Dim ptr3 As GTA.Native.Pointer = GetType(GTA.Vehicle)
 
             ' The pointer order is vehicle, driver, passenger, matching ptr3, ptr1, ptr2.
             Dim response As Boolean = GTA.Native.Function.Call(Of Boolean)("CREATE_EMERGENCY_SERVICES_CAR_RETURN_DRIVER", New GTA.Model(name).Hash, pos.X, pos.Y, pos.Z, ptr3, ptr1, ptr2)

@@ -22,12 +22,12 @@ Public Class Functions
     Dim versionText As DrawItem
     Dim betaText As DrawItem
     Dim updateText As DrawItem
-    Shared lockObject1 As New Object
+    Shared logFileLock As New Object
     Dim lockObject0 As New Object
 
 
     Sub New()
-        PDList.Add(New Vector3(80, 1251, 16), New Vector3(84, 1240, 16)) 'first one in line is the spawn point, second one is the heading
+        PDList.Add(New Vector3(80, 1251, 16), New Vector3(84, 1240, 16)) 'first one in line is the spawn point, second one is where the cop car spawns
         PDList.Add(New Vector3(48, 680, 15), New Vector3(54, 668, 15))
         PDList.Add(New Vector3(213, 211, 11), New Vector3(264, 205, 6))
         PDList.Add(New Vector3(992, 1876, 24), New Vector3(997, 1885, 24))
@@ -50,7 +50,7 @@ Public Class Functions
 
     Public Function ByteArrayToFile(ByVal _FileName As String, ByVal _ByteArray As Byte()) As Boolean
         Try
-            ' Open file for reading
+            ' Create the file (or empty it) for writing
             Dim _FileStream As New System.IO.FileStream(_FileName, System.IO.FileMode.Create, System.IO.FileAccess.Write)
             ' Writes a block of bytes to this stream using data from a byte array.
             _FileStream.Write(_ByteArray, 0, _ByteArray.Length)
@@ -209,7 +209,7 @@ Public Class Functions
         Dim currentPedIndex As Integer = 0
         Dim c As Integer = 0
         Dim c1 As Integer = 0
-        For Each p As Ped In World.GetPeds(Player.Character.Position, radius) 'makes p = each player has the right model, find the ped
+        For Each p As Ped In World.GetPeds(Player.Character.Position, radius) 'each ped near the player, other than the player
             If Exists(p) AndAlso p <> Player.Character Then
                 currentPedIndex = currentPedIndex + 1
                 pedCount = pedCount + 1
@@ -249,7 +249,7 @@ Public Class Functions
     End Function
 
     Public Sub AppendLog(ByVal text As String, ByVal section As String)
-        SyncLock lockObject1
+        SyncLock logFileLock
             text = "[" + DateTime.Now + "] [" + section + "] " + text + Environment.NewLine
             File.AppendAllText("LCPDFRErrorLogging.txt", text)
         End SyncLock
@@ -341,12 +341,12 @@ Public Class Functions
         End If
     End Sub
 
-    Public Function selectCop(ByVal d As String) As Boolean
+    Public Function selectCop(ByVal direction As String) As Boolean
         If Action_Duty.copSelected > ModelArrays.cops.Length - 1 Then
             Action_Duty.copSelected = 0
         End If
 
-        If d = "right" Then
+        If direction = "right" Then
             Player.Model = ModelArrays.cops(Action_Duty.copSelected)
             Player.Character.RandomizeOutfit()
             If Player.Model = "M_Y_Clubfit" Then
@@ -358,7 +358,7 @@ Public Class Functions
             End If
             ObjectVars.lcpdFunc.DisplayMessage("help", "press left to randomize appearance, press right to select a different model and then press up to continue", 2000, False)
             Action_Duty.copSelected += 1
-            Action_Duty.valid = True
+            Action_Duty.copModelChosen = True
         Else
             Dim selectedCopID As Integer
 
@@ -373,17 +373,17 @@ Public Class Functions
 
             If Player.Model = "M_Y_Clubfit" Then
                 Native.Function.Call("SET_CHAR_COMPONENT_VARIATION", Player.Character, 1, 1, 0)
-                Action_Duty.valid = True
+                Action_Duty.copModelChosen = True
             End If
         End If
 
         Return True
     End Function
 
-    Public Function selectCar(ByVal d As String) As Boolean
+    Public Function selectCar(ByVal direction As String) As Boolean
         Dim p As Vector3 = Action_Duty.nextPD2
         If Exists(Action_Duty.pcopcar) Then Action_Duty.pcopcar.Delete()
-        If d = "right" Then
+        If direction = "right" Then
             Action_Duty.copCarSelected = Action_Duty.copCarSelected + 1
         Else
             Action_Duty.copCarSelected = Action_Duty.copCarSelected - 1
@@ -414,7 +414,7 @@ Public Class Functions
             ObjectVars.lcpdFunc.DisplayMessage("help", "Press left/right to select a different model and then press down to finish", 2000, False)
             Action_Duty.pcopcar.PlaceOnGroundProperly()
             Player.Character.WarpIntoVehicle(Action_Duty.pcopcar, VehicleSeat.Driver)
-            Action_Duty.valid2 = True
+            Action_Duty.copCarChosen = True
         End If
         Return True
     End Function
@@ -677,11 +677,9 @@ Public Class Functions
                 Dim bckMdl As Integer = ObjectVars.lcpdFunc.GenerateRandomValue(2, 0)
                 Dim spawnerModel As Integer
                 If bckMdl = 0 Then
-                    Dim basicPoliceCarModel As Model = New Model("POLICE")
-                    spawnerModel = basicPoliceCarModel.Hash
+                    spawnerModel = New Model("POLICE").Hash
                 Else
-                    Dim norewriteModel As Model = New Model("POLICE2")
-                    spawnerModel = norewriteModel.Hash
+                    spawnerModel = New Model("POLICE2").Hash
                 End If
 
                 Dim ncCreated As Boolean = False
@@ -735,8 +733,7 @@ Public Class Functions
             Dim copCarPointer As Native.Pointer = GetType(Vehicle)
             Dim copDriverPointer As Native.Pointer = GetType(Ped)
             Dim copBuddyPointer As Native.Pointer = GetType(Ped)
-            Dim basicPoliceCarModel As Model = Model.BasicPoliceCarModel
-            Dim spawnerModel As Integer = basicPoliceCarModel.Hash
+            Dim spawnerModel As Integer = Model.BasicPoliceCarModel.Hash
             Native.Function.Call("REQUEST_MODEL", spawnerModel)
             Dim ncCreated As Boolean = Native.Function.Call(Of Boolean)("CREATE_EMERGENCY_SERVICES_CAR_RETURN_DRIVER", spawnerModel, target.X, target.Y, target.Z, copCarPointer, copDriverPointer, copBuddyPointer)
             If Not ncCreated Then
@@ -783,9 +780,9 @@ Public Class Functions
         End If
     End Sub
 
-    Public Sub DrawText(ByVal t As String, ByVal d As Integer)
-        LCPDdrawduration = d
-        LCPDdrawtext = t
+    Public Sub DrawText(ByVal text As String, ByVal duration As Integer)
+        LCPDdrawduration = duration
+        LCPDdrawtext = text
         LCPDdrawswitch = 1
     End Sub
 
@@ -863,7 +860,7 @@ Public Class Functions
 
     End Sub
     Public Sub ToggleCar()
-        If Action_Duty.valid = True Then
+        If Action_Duty.copModelChosen = True Then
             Action_Duty.car = True
             Action_Duty.skin = False
             Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", "~y~[INFO]~w~ Use the left/right arrow keys to select a car model.", 5000, 1)
@@ -872,7 +869,7 @@ Public Class Functions
 
     Public Sub ToggleOff()
 
-        If Action_Duty.valid = True AndAlso Action_Duty.valid2 = True Then
+        If Action_Duty.copModelChosen = True AndAlso Action_Duty.copCarChosen = True Then
             Dim playerPed As Ped = Player.Character
 
             GlobalVars.OnDuty = 1
@@ -885,8 +882,8 @@ Public Class Functions
 
             playerPed.WarpIntoVehicle(Action_Duty.pcopcar, VehicleSeat.Driver)
             Action_Duty.bnopolice = True
-            Action_Duty.valid2 = False
-            Action_Duty.valid = False
+            Action_Duty.copCarChosen = False
+            Action_Duty.copModelChosen = False
             Action_Duty.car = False
             Action_Duty.skin = False
 

@@ -46,8 +46,8 @@ Namespace FirstResponse.LCPD
                 Player.CanControlCharacter = False
                 Native.Function.Call("PRINT_STRING_WITH_LITERAL_STRING_NOW", "STRING", "Use the left & right arrow keys to browse models.", 5000, 1)
                 Action_Duty.skin = True
-                Action_Duty.valid = False
-                Action_Duty.valid2 = False
+                Action_Duty.copModelChosen = False
+                Action_Duty.copCarChosen = False
 
             Else
 
